@@ -1,0 +1,105 @@
+Option Compare Text
+Imports Foxtable
+
+Partial Public Module UserCode
+
+    ''' <summary>
+    ''' Groups 采购明细账 lines by 品名 and 规格, summing 数量 and 金额, into Main's APP027Table1.
+    ''' </summary>
+    Public Sub Click_fff30d98(ByVal e As Foxtable.ControlEventArgs)
+
+        Foxtable.GlobalProperties.Vars.Var("Pcode") = "APP027"
+        Foxtable.GlobalProperties.Vars.Var("Pgrid") = "采购明细账"
+        ' Filter starts as Nothing, and VB compares that as "", so the first clause gets no
+        ' leading And.
+        Dim Filter As String
+
+        '===得到查询条件
+
+        With CType(GlobalProperties.Forms("Main").Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "Table1").Table, Table)
+
+            Dim F1 As Object = e.Form.Controls("ComboBox1") '分厂
+            If F1.value Is Nothing Then
+
+
+            Else
+
+                ' Quotes are doubled so A'B becomes 'A''B'.
+                Filter = "{单据主表}.分厂 = " & "'" & Replace(CStr(F1.value), "'", "''") & "'"
+
+            End If
+            F1 = Nothing
+
+            Dim F2 As Object = e.Form.Controls("ComboBox2") '一级单位
+            If F2.Value Is Nothing Then
+
+            Else
+                If Filter > "" Then Filter &= " And "
+                Filter &= "{单据主表}.一级单位 = " & "'" & Replace(CStr(F2.value), "'", "''") & "'"
+            End If
+            F2 = Nothing
+
+
+            Dim F3 As Object = e.Form.Controls("ComboBox3") '品名
+            If F3.Value Is Nothing Then
+
+            Else
+                If Filter > "" Then Filter &= " And "
+                Filter &= "品名 = " & "'" & Replace(CStr(F3.value), "'", "''") & "'"
+            End If
+            F3 = Nothing
+
+
+            Dim F4 As Object = e.Form.Controls("ComboBox4") '规格
+            If F4.Value Is Nothing Then
+
+            Else
+                If Filter > "" Then Filter &= " And "
+                Filter &= "规格 = " & "'" & Replace(CStr(F4.value), "'", "''") & "'"
+            End If
+            F4 = Nothing
+
+
+            Dim F5 As Object = e.Form.Controls("DateTimePicker1") '开始日期
+            If F5.Value Is Nothing Then
+
+            Else
+                If Filter > "" Then Filter &= " And "
+                Filter &= "{单据主表}.单据日期 >= " & "#" & F5.Value & "#"
+            End If
+            F5 = Nothing
+
+
+            Dim F6 As Object = e.Form.Controls("DateTimePicker2") '结束日期
+            If F6.Value Is Nothing Then
+
+            Else
+                If Filter > "" Then Filter &= " And "
+                ' Dates go between # marks. Both ends are inclusive, >= the start and <= the end.
+                Filter &= "{单据主表}.单据日期 <= " & "#" & F6.Value & "#"
+            End If
+            F6 = Nothing
+
+            If Filter > "" Then Filter &= " And "
+            ' The 单据类型 clause is always appended, so Filter is never empty when the source is
+            ' built.
+            Filter &= "{单据主表}.单据类型 = '" & "2" & "'"
+
+            Dim t1 As New Foxtable.SQLGroupTableBuilder("查询表1", "单据子表")
+            t1.ConnectionName = ("erp") '必写子句
+            ' 单据类型 is in both joined tables, hence the {单据主表}. prefix in the filter.
+            t1.AddTable("单据子表", New String() {"单据编号", "单据类型"}, "单据主表", New String() {"单据编号", "单据类型"}, JoinModeEnum.LeftJoin)
+            t1.Groups.AddDef("品名")
+            t1.Groups.AddDef("规格")
+            t1.Totals.AddDef("数量")
+            t1.Totals.AddDef("金额")
+            ' Adds a grand total row under the groups.
+            t1.VerticalTotal = True
+            t1.Filter = Filter
+
+            .DataSource = t1.BuildDataSource
+        End With
+
+    End Sub
+
+End Module

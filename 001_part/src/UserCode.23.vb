@@ -1,0 +1,94 @@
+Option Compare Text
+Imports Foxtable
+
+Partial Public Module UserCode
+
+    ''' <summary>
+    ''' Loads 入库明细账 rows into the grid on form Main named Pcode &amp; "Table1", which is
+    ''' APP022Table1 here.
+    ''' </summary>
+    Public Sub Click_37e82c36(ByVal e As Foxtable.ControlEventArgs)
+
+        Foxtable.GlobalProperties.Vars.Var("Pcode") = "APP022"
+        Foxtable.GlobalProperties.Vars.Var("Pgrid") = "入库明细账"
+        ' Filter starts as Nothing, and VB compares that as "", so the first clause gets no
+        ' leading And.
+        Dim Filter As String
+
+        '===得到查询条件
+
+        With CType(GlobalProperties.Forms("Main").Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "Table1").Table, Table)
+
+            Dim F1 As Object = e.Form.Controls("ComboBox1") '分厂
+            If F1.value Is Nothing Then
+
+
+            Else
+
+                ' Single quotes are doubled so the literal stays intact: A'B becomes 'A''B'.
+                Filter = "{单据主表}.分厂 = " & "'" & Replace(CStr(F1.value), "'", "''") & "'"
+
+            End If
+            F1 = Nothing
+
+            Dim F2 As Object = e.Form.Controls("ComboBox2") '品名
+            If F2.Value Is Nothing Then
+
+            Else
+                If Filter > "" Then Filter &= " And "
+                Filter &= "品名 = " & "'" & Replace(CStr(F2.value), "'", "''") & "'"
+            End If
+            F2 = Nothing
+
+            Dim F3 As Object = e.Form.Controls("ComboBox3") '规格
+            If F3.Value Is Nothing Then
+
+            Else
+                If Filter > "" Then Filter &= " And "
+                Filter &= "规格 = " & "'" & Replace(CStr(F3.value), "'", "''") & "'"
+            End If
+            F3 = Nothing
+
+
+            Dim F4 As Object = e.Form.Controls("DateTimePicker1") '日期
+            If F4.Value Is Nothing Then
+
+            Else
+                If Filter > "" Then Filter &= " And "
+                ' Dates go between # marks. Both ends are inclusive, >= the start and <= the end.
+                Filter &= "{单据主表}.单据日期 >= " & "#" & F4.Value & "#"
+            End If
+            F4 = Nothing
+
+
+            Dim F5 As Object = e.Form.Controls("DateTimePicker2") '日期
+            If F5.Value Is Nothing Then
+
+            Else
+                If Filter > "" Then Filter &= " And "
+                Filter &= "{单据主表}.单据日期 <= " & "#" & F5.Value & "#"
+            End If
+            F5 = Nothing
+
+
+            If Filter > "" Then Filter &= " And "
+            ' The 单据类型 clause is always added, so Filter is never empty when the builder runs.
+            Filter &= "{单据主表}.单据类型 = '" & "1" & "'"
+
+            Dim t1 As New Foxtable.SQLJoinTableBuilder("查询表1", "单据子表")
+            t1.ConnectionName = ("erp") '必写子句
+            ' 单据类型 is in both joined tables, hence the {单据主表}. prefix in the filter and {单据子表}. on
+            ' 单据编号.
+            t1.AddTable("单据子表", New String() {"单据编号", "单据类型"}, "单据主表", New String() {"单据编号", "单据类型"}, JoinModeEnum.LeftJoin)
+            t1.AddCols("单据日期")
+            t1.AddExp("分厂", "分厂")
+            t1.AddCols("品名", "规格", "单位", "数量", "{单据子表}.单据编号")
+
+            t1.Filter = Filter
+
+            .DataSource = t1.BuildDataSource
+        End With
+
+    End Sub
+
+End Module

@@ -1,0 +1,17 @@
+Imports Foxtable
+
+Partial Public Module UserCode
+
+    ''' <summary>
+    ''' Lists customers with 客户类型 '1', queried again every time the box gets focus.
+    ''' </summary>
+    Public Sub Enter_5a5f2f5c(ByVal e As Foxtable.ControlEventArgs)
+
+        Dim Sql As New SQLCommand
+        Sql.ConnectionName = "erp"
+        Sql.CommandText = "select 客户名称 from {客户表} where 客户类型 = '1'"
+        Dim DT As DataTable = Sql.ExecuteReader
+        e.Sender.Combolist = DT.GetComboListString("客户名称")
+    End Sub
+
+End Module

@@ -1,0 +1,32 @@
+Option Compare Text
+Imports Foxtable
+
+Partial Public Module UserCode
+
+   Public Sub Click_7024141a(ByVal e As Foxtable.ControlEventArgs)
+      Dim Message As String = e.Form.Controls("TextBox1").text
+      If Message <> "" Then
+         ' A new SRLX value is saved only when that exact pair is not yet in 配置表.
+         Dim r As DataRow = Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'SRLX' and 值 = '" & Message & "'")
+         If r Is Nothing Then
+            Dim r1 As DataRow = Foxtable.GlobalProperties.DataTables("配置表").AddNew
+            r1("项目") = "SRLX"
+            r1("值") = Message
+            r1.Save()
+            e.Form.Controls("ListBox1").items.add(Message)
+            e.Form.Controls("ListBox1").SelectedItem = Message
+            e.Form.Controls("TextBox1").text = ""
+         Else
+
+            ' A duplicate keeps the typed text and is reported through Tsxx instead.
+            Foxtable.GlobalProperties.Vars.Var("Message") = "该项目已经存在!"
+            Foxtable.GlobalProperties.Forms("Tsxx").Show(Int32.MaxValue)
+         End If
+
+      End If
+
+      e.Form.Controls("TextBox1").Select()
+
+   End Sub
+
+End Module

@@ -1,0 +1,8 @@
+Partial Public Module UserCode
+
+   Public Sub Enter_cb3d0cca(ByVal e As Foxtable.ControlEventArgs)
+      ' Refills from the Ywry rows of 配置表 each time the box gets focus.
+      e.Sender.ComboList = Foxtable.GlobalProperties.DataTables("配置表").GetComboListString("值", "项目 = 'Ywry'", "值")
+   End Sub
+
+End Module

@@ -1,0 +1,19 @@
+Imports Foxtable
+
+Partial Public Module UserCode
+
+    Public Sub DropDownOpening_f277d1f1(ByVal e As Foxtable.FormEventArgs)
+
+
+        Dim L As Foxtable.WinForm.ListBox = DirectCast(e.Form.Controls("ListBox1"), Foxtable.WinForm.ListBox)
+        ' The list is cleared first, so reopening the drop-down does not show the FCSJ values
+        ' twice.
+        L.Items.Clear()
+
+        For Each R As DataRow In Foxtable.GlobalProperties.DataTables("配置表").Select("项目 = 'FCSJ'")
+            L.Items.Add(R("值"))
+
+        Next
+    End Sub
+
+End Module

@@ -1,0 +1,39 @@
+Option Compare Text
+Imports Foxtable
+
+Partial Public Module UserCode
+
+    Public Sub Click_f2e9f370(ByVal e As Foxtable.ControlEventArgs)
+        Dim Message As String = e.Form.Controls("TextBox1").text
+        If Message <> "" Then
+            ' Only a Ywry value not yet in 配置表 is saved as a new row.
+            If Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'Ywry' and 值 = '" & Message & "'") Is Nothing Then
+                Dim r1 As DataRow = Foxtable.GlobalProperties.DataTables("配置表").AddNew
+                r1("项目") = "Ywry"
+                r1("值") = Message
+                r1.Save()
+
+            End If
+            e.Form.Controls("ListBox1").items.add(Message)
+            e.Form.Controls("ListBox1").selecteditem = Message
+        End If
+
+        ' While Main is open, its customer tree is rebuilt from 配置表 with root A and one child per
+        ' value, keyed by that value.
+        If Foxtable.GlobalProperties.Forms("Main").Opened Then
+
+            Dim S1 As TreeView = Foxtable.GlobalProperties.Forms("Main").Controls("APP007TreeView1").basecontrol
+            S1.Nodes.Clear()
+            Dim Hj2 As TreeNode = S1.Nodes.Add("A", "全部客户")
+            For Each R As DataRow In GlobalProperties.DataTables("配置表").Select("项目 = 'Ywry'")
+                Hj2.Nodes.Add(R("值"), R("值"))
+
+            Next
+        End If
+
+        e.Form.Controls("TextBox1").text = ""
+        e.Form.Controls("TextBox1").Select()
+
+    End Sub
+
+End Module
