@@ -337,6 +337,23 @@ Partial Public Module UserCode
     End Function
 
     Function AAPP024CB5(ByVal ParamArray Args() As Object)
+        Vars.Var("Pcode") = "APP024"
+        Vars.Var("Pgrid") = "收款业务"
+        With Forms("Main")
+            Dim tb As Table = .Controls(Vars.Var("Pcode") & "Table1").Table
+
+            tb.SubtotalGroups.Clear()
+            Dim sg1 As New Foxtable.SubtotalGroup
+            sg1.Aggregate = Foxtable.AggregateEnum.Sum
+            ' GroupOn "*" makes one group over all rows, so 总计 is the sum of 金额 over every
+            ' receipt shown, placed above the data.
+            sg1.GroupOn = "*"
+            sg1.TotalOn = "金额"
+            sg1.Caption = "总计"
+            tb.GroupAboveData = True
+            tb.SubtotalGroups.Add(sg1)
+            tb.Subtotal()
+        End With
 
     End Function
 

@@ -350,6 +350,23 @@ Partial Public Module UserCode
 #Region "合计"
     Function AAPP006CB5(ByVal Args() As Object)
         '此处可以放置您自己添加的代码
+        Vars("Pcode") = "APP006"
+        Vars("Pgrid") = "付款业务"
+        With Forms("Main")
+            Dim tb As Table = .Controls(Vars("Pcode") & "Table1").Table
+
+            tb.SubtotalGroups.Clear()
+            Dim sg1 As New Foxtable.SubtotalGroup
+            sg1.Aggregate = Foxtable.AggregateEnum.Sum
+            ' GroupOn "*" makes one group over all rows, so 总计 is the sum of 金额 over every
+            ' payment shown, placed above the data.
+            sg1.GroupOn = "*"
+            sg1.TotalOn = "金额"
+            sg1.Caption = "总计"
+            tb.GroupAboveData = True
+            tb.SubtotalGroups.Add(sg1)
+            tb.Subtotal()
+        End With
 
     End Function
 #End Region

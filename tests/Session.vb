@@ -1,0 +1,108 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports Mono.Data.Sqlite
+
+''' <summary>
+''' Runs the program as its users do: a fresh copy of Project/ opened by the host, forms clicked
+''' on one UI thread; message boxes and preview windows are recorded and closed.
+''' </summary>
+Public Class Session
+    Public ReadOnly Folder As String
+    Public ReadOnly Messages As New List(Of String)
+    Public ReadOnly Output As New StringWriter
+
+    Private Sub New()
+        Folder = Path.Combine(Path.GetTempPath(), "fxtest_" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
+        Dim source As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Session).Assembly.Location), "..", "Project"))
+        For Each f As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            If f.EndsWith("data.mdb") OrElse f.EndsWith("project.cfg") OrElse f.Contains("Reports") Then Continue For
+            Dim target As String = Folder & f.Substring(source.Length + 1)
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.Copy(f, target)
+        Next
+    End Sub
+
+    ''' <summary>Starts the host on a fresh project and runs the steps on its UI thread.</summary>
+    Public Shared Sub Run(ByVal steps As Action(Of Session), Optional ByVal prepare As Action(Of Session) = Nothing)
+        Dim s As New Session
+        If prepare IsNot Nothing Then prepare(s)
+        Dim failure As Exception = Nothing
+        Dim t As New Thread(Sub()
+                                Dim watch As New System.Windows.Forms.Timer With {.Interval = 50}
+                                AddHandler watch.Tick, AddressOf s.Answer
+                                watch.Start()
+                                Dim out As TextWriter = Console.Out
+                                Console.SetOut(s.Output)
+                                Try
+                                    Foxtable.Syscmd.Project.Exited = False
+                                    Foxtable.Host.Start(s.Folder)
+                                    steps(s)
+                                Catch ex As Exception
+                                    failure = ex
+                                Finally
+                                    Console.SetOut(out)
+                                    watch.Stop()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        f.Dispose()
+                                    Next
+                                End Try
+                            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        t.Join()
+        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+    End Sub
+
+    ''' <summary>Records and closes message boxes and print previews.</summary>
+    Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.GetType().Name.Contains("MessageBox") Then
+                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                f.Close()
+            ElseIf f.Text = "打印预览" Then
+                Messages.Add(f.Controls("Preview").Text)
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    Public Function Form(ByVal name As String) As Foxtable.WinForm.Form
+        Return Foxtable.Forms(name)
+    End Function
+
+    Public Function Control(ByVal form As String, ByVal name As String) As Object
+        Return Foxtable.Forms(form).Controls(name)
+    End Function
+
+    Public Sub Click(ByVal form As String, ByVal name As String)
+        CType(Control(form, name), Button).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    Public Sub SetValue(ByVal form As String, ByVal name As String, ByVal value As Object)
+        Control(form, name).Value = value
+    End Sub
+
+    ''' <summary>Logs in with the given password and opens Main.</summary>
+    Public Sub Login(Optional ByVal password As String = "888")
+        SetValue("Login", "TextBox1", "Admin")
+        SetValue("Login", "TextBox2", password)
+        Click("Login", "Button1")
+    End Sub
+
+    ''' <summary>Runs a query on the project's database file.</summary>
+    Public Function Query(ByVal text As String) As System.Data.DataTable
+        Using cn As New SqliteConnection("Data Source=" & Folder & "bin/data.mdb")
+            Dim t As New System.Data.DataTable
+            Using a As New SqliteDataAdapter(text, cn)
+                a.Fill(t)
+            End Using
+            Return t
+        End Using
+    End Function
+
+    Public Function Scalar(ByVal text As String) As Object
+        Return Query(text).Rows(0)(0)
+    End Function
+End Class
