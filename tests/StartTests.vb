@@ -33,4 +33,14 @@ Public Class StartTests
                         Assert.False(s.Form("Login").Opened)
                     End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ExitButtonEndsTheFoxtableProcess()
+        Dim program As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "foxtable")
+        Directory.CreateDirectory(Path.GetDirectoryName(program))
+        File.Copy("/bin/sleep", program)
+        Dim p As Process = Process.Start(program, "60")
+        Session.Run(Sub(s) s.Click("Login", "Button2"))
+        Assert.True(p.WaitForExit(5000))
+    End Sub
 End Class
