@@ -92,6 +92,18 @@ Partial Public Module UserCode
         ' row was saved above.
         Execute("APP006Cb7")
     End Function
+    Function AAPP006CB2(ByVal ParamArray Args() As System.Object) As System.Object
+        Var("Pcode") = "APP006"
+        Var("Pgrid") = "付款业务"
+        Dim f = Forms("Main")
+        Dim sc As Foxtable.WinForm.SplitContainer = f.Controls(Var("Pcode") & "SplitContainer1")
+        CType(f.Controls(Var("Pcode") & "Panel1"), Foxtable.WinForm.Panel).ClearControl()
+        For i As Integer = 1 To 4
+            f.Controls(Var("Pcode") & "Cb" & i).Enabled = False
+        Next
+        f.Controls(Var("Pcode") & "flag").value = "N"
+        sc.Panel1.Collapsed = False
+    End Function
     ''' <summary>
     ''' APP006 的“新增”按钮
     ''' </summary>

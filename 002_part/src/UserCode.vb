@@ -277,6 +277,42 @@ Partial Public Module UserCode
         Foxtable.GlobalProperties.Functions.Execute("APP004Cb7")
     End Function
 
+    Function AAPP004CB2(ByVal ParamArray Args() As Object)
+        '新增: 打开录入面板
+        Foxtable.GlobalProperties.Vars.Var("Pcode") = "APP004"
+        Foxtable.GlobalProperties.Vars.Var("Pgrid") = "供方档案"
+        Dim frm = Foxtable.GlobalProperties.Forms("Main")
+        Dim sc As Foxtable.WinForm.SplitContainer = frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "SplitContainer1")
+        For Each c As String In "TextBox1,TextBox2,TextBox3,TextBox4,TextBox5,TextBox6,NumericComboBox1,CheckBox1".Split(",")
+            frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & c).BindingField = ""
+        Next
+        CType(frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "Panel1"), Foxtable.WinForm.Panel).ClearControl()
+        For i As Integer = 1 To 4
+            frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "Cb" & i).Enabled = False
+        Next
+        frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "flag").value = "N"
+        sc.Panel1.Collapsed = False
+    End Function
+
+    Function AAPP004CB5(ByVal ParamArray Args() As Object)
+        '修改: 录入面板绑定当前行
+        Foxtable.GlobalProperties.Vars.Var("Pcode") = "APP004"
+        Foxtable.GlobalProperties.Vars.Var("Pgrid") = "供方档案"
+        Dim frm = Foxtable.GlobalProperties.Forms("Main")
+        Dim sc As Foxtable.WinForm.SplitContainer = frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "SplitContainer1")
+        If frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "Table1").Table.Current Is Nothing Then Exit Function
+        Dim ctrls_() As String = "TextBox1,TextBox2,TextBox3,TextBox4,TextBox5,TextBox6,NumericComboBox1,CheckBox1".Split(",")
+        Dim cols_() As String = "客户名称,客户地址,老板,电话,手机,备注,期初金额,启用".Split(",")
+        For i As Integer = 0 To ctrls_.Length - 1
+            frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & ctrls_(i)).BindingField = "Main_" & Foxtable.GlobalProperties.Vars.Var("Pcode") & "Table1." & cols_(i)
+        Next
+        For i As Integer = 1 To 4
+            frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "Cb" & i).Enabled = False
+        Next
+        frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "flag").value = "Y"
+        sc.Panel1.Collapsed = False
+    End Function
+
     Function AAPP004CB7(ByVal ParamArray Args() As Object)
         Foxtable.GlobalProperties.Vars.Var("Pcode") = "APP004"
         Foxtable.GlobalProperties.Vars.Var("Pgrid") = "供方档案"

@@ -14,6 +14,13 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
+        Private Bound As Binding
+        Public WriteOnly Property BindingField As String
+            Set(ByVal v As String)
+                Bound = Binding.Rebind(Bound, v, Me)
+            End Set
+        End Property
+
         Public ReadOnly Property basecontrol As System.Windows.Forms.Control
             Get
                 Return Me
@@ -117,6 +124,13 @@ Namespace Foxtable.WinForm
             End Get
             Set(ByVal v As Object)
                 Checked = (v IsNot Nothing AndAlso CBool(v))
+            End Set
+        End Property
+
+        Private Bound As Binding
+        Public WriteOnly Property BindingField As String
+            Set(ByVal v As String)
+                Bound = Binding.Rebind(Bound, v, Me)
             End Set
         End Property
     End Class

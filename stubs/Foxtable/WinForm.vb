@@ -303,6 +303,21 @@ Namespace Foxtable.WinForm
             Show()
         End Sub
 
+        Public Sub Detach()
+            RemoveHandler Table.Source.CurrentChanged, AddressOf Show
+            RemoveHandler Table.Source.ListChanged, AddressOf Show
+            RemoveHandler CType(Control, System.Windows.Forms.Control).TextChanged, AddressOf Write
+            If TypeOf Control Is System.Windows.Forms.CheckBox Then RemoveHandler CType(Control, System.Windows.Forms.CheckBox).CheckedChanged, AddressOf Write
+        End Sub
+
+        ''' <summary>Binds a control to "Table.Column" of Tables (empty: unbinds); used by BindingField.</summary>
+        Public Shared Function Rebind(ByVal old As Binding, ByVal field As String, ByVal control As System.Windows.Forms.Control) As Binding
+            If old IsNot Nothing Then old.Detach()
+            If field = "" Then Return Nothing
+            Dim i As Integer = field.LastIndexOf("."c)
+            Return New Binding(Tables(field.Substring(0, i)), field.Substring(i + 1), control)
+        End Function
+
         Private Sub Show()
             If Busy Then Return
             Busy = True

@@ -1,0 +1,261 @@
+Imports System.IO
+Imports System.Reflection
+Imports NPOI.HSSF.UserModel
+
+''' <summary>J13, J15–J21: the to-do list and purchasing.</summary>
+Public Class PurchasingTests
+    Private Shared Function Grid(ByVal s As Session, ByVal name As String, Optional ByVal form As String = "Main") As Foxtable.Table
+        Return s.Control(form, name).Table
+    End Function
+
+    ''' <summary>Raises a protected event method of a WinForms control, as the user's action does.</summary>
+    Private Shared Sub Raise(ByVal c As Object, ByVal method As String, ByVal e As EventArgs)
+        Dim m = GetType(DataGridView).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing)
+        If m Is Nothing Then m = GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance)
+        m.Invoke(c, {e})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>The sheet's cell texts, row by row, of an export under Reports/.</summary>
+    Private Shared Function Sheet(ByVal s As Session, ByVal file As String) As String
+        Using f As New FileStream(s.Folder & "Reports/" & file, FileMode.Open)
+            Dim sh = New HSSFWorkbook(f).GetSheetAt(0)
+            Return String.Join("|", Enumerable.Range(0, sh.LastRowNum + 1).SelectMany(Function(i) sh.GetRow(i).Cells.Select(Function(c) c.ToString())))
+        End Using
+    End Function
+
+    Private Shared Sub Supplier(ByVal s As Session, ByVal name As String, ByVal opening As Double)
+        s.Form("Main").OpenPage("APP004")
+        s.Click("Main", "APP004Cb2")
+        s.SetValue("Main", "APP004TextBox1", name)
+        s.SetValue("Main", "APP004NumericComboBox1", opening)
+        s.Click("Main", "APP004Cb6")
+    End Sub
+
+    ''' <summary>Order CG1 of 钢厂 for 一厂 with lines of 钢板 (2 × 100) and 钢管 (3 × 50), picked from Jcsj12.</summary>
+    Private Shared Sub Order(ByVal s As Session)
+        s.Query("insert into 产品表 (产品名称,规格型号,产品类别,计量单位,当前库存) values ('钢板','A1','原材料','张',5),('钢管','B2','原材料','根',0)")
+        s.Form("Main").OpenPage("APP005")
+        s.Click("Main", "APP005Cb2")
+        s.SetValue("Main", "APP005DateTimePicker210", Date.Today)
+        s.SetValue("Main", "APP005TextBox210", "CG1")
+        s.SetValue("Main", "APP005ComboBox210", "钢厂")
+        s.SetValue("Main", "APP005ComboBox211", "一厂")
+        Dim t2 = Grid(s, "APP005Table2"), g2 = s.Control("Main", "APP005Table2")
+        For i As Integer = 0 To 1
+            s.Click("Main", "APP005Cb7")
+            Dim col As Integer = g2.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index
+            Raise(g2, "OnCellClick", New DataGridViewCellEventArgs(col, i))
+            Grid(s, "Table1", "Jcsj12").Source.Position = i
+            Raise(s.Control("Jcsj12", "Table1"), "OnCellDoubleClick", New DataGridViewCellEventArgs(0, i))
+            t2.Current("数量") = {2, 3}(i) : t2.Current("单价") = {100, 50}(i) : t2.Current("金额") = {200, 150}(i)
+        Next
+        Assert.False(s.Form("Jcsj12").Opened)
+        Assert.Equal("钢管|B2|根", t2.Current("品名") & "|" & t2.Current("规格") & "|" & t2.Current("单位"))
+    End Sub
+
+    <Fact>
+    Public Sub ToDoListAddsFiltersDeletesSavesExportsAndColours()
+        Session.Run(Sub(s)
+                        s.Login()
+                        s.Form("Main").OpenPage("APP001")
+                        Dim t = Grid(s, "APP001Table1")
+                        For i As Integer = 1 To 3
+                            s.Click("Main", "APP001Cb2")
+                            t.Current("事项") = "事" & i
+                        Next
+                        Assert.True(t.Rows.All(Function(r) CDate(r("日期")) = Date.Today))
+                        t.Rows(0)("已完成") = True
+                        t.Rows(1)("日期") = Date.Today.AddDays(1)
+                        Dim g As DataGridView = s.Control("Main", "APP001Table1")
+                        Dim colours = Enumerable.Range(0, 3).Select(Function(i)
+                                                                        Dim e As New DataGridViewCellFormattingEventArgs(0, i, Nothing, GetType(String), New DataGridViewCellStyle)
+                                                                        Raise(g, "OnCellFormatting", e)
+                                                                        Return e.CellStyle.ForeColor.Name
+                                                                    End Function)
+                        Assert.Equal({"Gray", "Blue", "Red"}, colours)
+                        s.Click("Main", "APP001Cb4")
+                        Assert.Equal(3L, s.Scalar("select count(*) from 日程表"))
+                        s.SetValue("Main", "APP001DateTimePicker1", Date.Today.AddDays(1))
+                        s.Click("Main", "APP001Cb1")
+                        Assert.Equal("事2", t.Rows.Single()("事项"))
+                        s.Click("Main", "APP001Cb3")
+                        s.SetValue("Main", "APP001DateTimePicker1", Nothing)
+                        s.Click("Main", "APP001Cb1")
+                        s.Click("Main", "APP001Cb4")
+                        Assert.Equal(2L, s.Scalar("select count(*) from 日程表"))
+                        s.Click("Main", "APP001Cb5")
+                        Assert.Contains("事3", Sheet(s, "待办事项.xls"))
+                        Assert.Contains("open:", s.Output.ToString())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SupplierIsAddedWithOpeningPayableEditedExportedAndPrinted()
+        Session.Run(Sub(s)
+                        s.Login()
+                        Supplier(s, "钢厂", 5000)
+                        Assert.Equal("2|5000|5000|期初应付", String.Join("|", s.Query("select 客户类型, 期初金额, (select 结余 from 应收应付), (select 科目 from 应收应付) from 客户表 where 客户名称 = '钢厂'").Rows(0).ItemArray))
+                        Assert.True(CType(s.Control("Main", "APP004SplitContainer1"), SplitContainer).Panel1Collapsed)
+                        s.SetValue("Main", "APP004TextBox110", "钢")
+                        s.Click("Main", "APP004Cb1")
+                        s.Click("Main", "APP004Cb5")
+                        Assert.Equal("钢厂", s.Control("Main", "APP004TextBox1").Value)
+                        Assert.False(s.Control("Main", "APP004Cb1").Enabled)
+                        s.SetValue("Main", "APP004TextBox3", "张三")
+                        s.Click("Main", "APP004Cb6")
+                        Assert.Equal("张三", s.Scalar("select 老板 from 客户表 where 客户名称 = '钢厂'"))
+                        s.Click("Main", "APP004Cb3")
+                        Assert.Contains("张三", Sheet(s, "供应商资料.xls"))
+                        s.Click("Main", "APP004Cb4")
+                        Assert.Matches("供应商列表[\s\S]*钢厂[\s\S]*1家供应商", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseOrderPickedSavedPostedAndNotDeletable()
+        Session.Run(Sub(s)
+                        s.Login()
+                        Order(s)
+                        s.Click("Main", "APP005Cb9")
+                        Assert.Equal(2L, s.Scalar("select count(*) from 单据子表 where 单据编号 = 'CG1' and 单据类型 = '2'"))
+                        s.Click("Main", "APP005Cb6")
+                        s.SetValue("Main", "APP005TextBox110", "钢厂")
+                        s.Click("Main", "APP005Cb1")
+                        s.Click("Main", "APP005Cb3")
+                        s.Click("Main", "APP005Cb10")
+                        Assert.Equal("记账完毕!", s.Messages.Last())
+                        Assert.Equal("7|3", String.Join("|", s.Query("select 当前库存 from 产品表 order by _Identify").Rows.Cast(Of System.Data.DataRow).Select(Function(r) r(0))))
+                        Assert.Equal(1L, s.Scalar("select 记账标志 from 单据主表 where 单据编号 = 'CG1'"))
+                        s.Click("Main", "APP005Cb6")
+                        s.Click("Main", "APP005Cb11")
+                        Assert.Equal("单据已记账,无法删除!", s.Messages.Last())
+                        s.Click("Main", "APP005Cb4")
+                        Assert.Contains("CG1", Sheet(s, "采购单据.xls"))
+                        s.Click("Main", "APP005Cb5")
+                        Assert.Matches("采购单列表[\s\S]*CG1[\s\S]*1张采购单", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OrderSaveRefusesEachMissingOrWrongEntry()
+        Session.Run(Sub(s)
+                        s.Login()
+                        Order(s)
+                        Dim t2 = Grid(s, "APP005Table2")
+                        For Each c In {"APP005DateTimePicker210", "APP005TextBox210", "APP005ComboBox210", "APP005ComboBox211"}
+                            Dim v = s.Control("Main", c).Value
+                            s.SetValue("Main", c, Nothing)
+                            s.Click("Main", "APP005Cb9")
+                            s.SetValue("Main", c, v)
+                        Next
+                        t2.Current("数量") = DBNull.Value
+                        s.Click("Main", "APP005Cb9")
+                        t2.Current("数量") = 3
+                        t2.DataTable.DataRows.Clear(True)
+                        s.Click("Main", "APP005Cb9")
+                        s.Query("insert into 单据主表 (单据编号, 单据类型) values ('CG1', '2')")
+                        s.Click("Main", "APP005Cb9")
+                        Assert.Equal({"请填写采购单日期!", "请填写采购单编号!", "请填写供应商名称!", "请填写所属分厂!", "请检查品名或数量是否有未填写情况!", "无效单据,请填写单据明细!", "采购单编号重复,请仔细核对!"}, s.Messages)
+                        Assert.Equal(0L, s.Scalar("select count(*) from 单据子表"))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PostIsRefusedWhileUnsavedAndAddsToTheRunningPayable()
+        Session.Run(Sub(s)
+                        s.Login()
+                        Supplier(s, "钢厂", 1000)
+                        Order(s)
+                        s.Click("Main", "APP005Cb10")
+                        Assert.Equal("单据未保存,请先保存单据!", s.Messages.Last())
+                        Assert.Equal(0L, s.Scalar("select count(*) from 单据主表"))
+                        s.Click("Main", "APP005Cb9")
+                        s.Click("Main", "APP005Cb6")
+                        Grid(s, "APP005Table1").DataTable.Load()
+                        s.Click("Main", "APP005Cb3")
+                        s.Click("Main", "APP005Cb10")
+                        Assert.Equal("1000|350|0|1350|采购应付|CG1", String.Join("|", s.Query("select 期初,贷方,借方,结余,科目,备注 from 应收应付 order by _Identify desc").Rows(0).ItemArray))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PaymentLowersAccountAndWritesBothLedgers()
+        Session.Run(Sub(s)
+                        s.Login()
+                        Supplier(s, "钢厂", 5000)
+                        s.Query("insert into 账户表 (账户名称, 当前余额) values ('现金', 3000); insert into 资金表 (账户, 结余) values ('现金', 3000)")
+                        s.Form("Main").OpenPage("APP006")
+                        s.Click("Main", "APP006Cb2")
+                        Assert.False(CType(s.Control("Main", "APP006SplitContainer1"), SplitContainer).Panel1Collapsed)
+                        s.SetValue("Main", "APP006DateTimePicker1", Date.Today)
+                        s.SetValue("Main", "APP006ComboBox1", "现金")
+                        s.SetValue("Main", "APP006ComboBox2", "钢厂")
+                        s.SetValue("Main", "APP006NumericComboBox1", 1200)
+                        s.Click("Main", "APP006Cb6")
+                        Assert.Equal(1800.0, s.Scalar("select 当前余额 from 账户表"))
+                        Assert.Equal("5000|1200|3800", String.Join("|", s.Query("select 期初,借方,结余 from 应收应付 order by _Identify desc").Rows(0).ItemArray))
+                        Assert.Equal("1200|1800|2", String.Join("|", s.Query("select 支出,结余,单据类别 from 资金表 order by _Identify desc").Rows(0).ItemArray))
+                        s.SetValue("Main", "APP006Combobox110", "现金")
+                        s.Click("Main", "APP006Cb1")
+                        s.Click("Main", "APP006Cb5")
+                        Dim g As DataGridView = s.Control("Main", "APP006Table1")
+                        Assert.Equal("总计", g.Rows(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible).FormattedValue)
+                        s.Click("Main", "APP006Cb3")
+                        Assert.Contains("1200", Sheet(s, "付款单据.xls"))
+                        s.Click("Main", "APP006Cb4")
+                        Assert.Matches("付款单列表[\s\S]*钢厂[\s\S]*1笔付款业务", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PayablesShowSupplierLines()
+        Session.Run(Sub(s)
+                        s.Login()
+                        Supplier(s, "钢厂", 5000)
+                        Supplier(s, "铁厂", 700)
+                        s.Form("Main").OpenPage("APP023")
+                        s.SetValue("Main", "APP023DateTimePicker110", Date.Today.AddDays(-1))
+                        s.Click("Main", "APP023Cb1")
+                        Assert.Equal(2, Grid(s, "APP023Table1").Rows.Count)
+                        s.SetValue("Main", "APP023Combobox110", "铁厂")
+                        s.Click("Main", "APP023Cb1")
+                        Assert.Equal(700.0, CDbl(Grid(s, "APP023Table1").Rows.Single()("结余应付")))
+                        s.Click("Main", "APP023Cb2")
+                        Assert.Contains("期初应付", Sheet(s, "应付账款.xls"))
+                        s.Click("Main", "APP023Cb3")
+                        Assert.Matches("应付账款[\s\S]*铁厂[\s\S]*700", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseLedgerPicksListsGroupsAndClears()
+        Session.Run(Sub(s)
+                        s.Login()
+                        Supplier(s, "钢厂", 0)
+                        Order(s)
+                        s.Click("Main", "APP005Cb9")
+                        s.Form("Main").OpenPage("APP027")
+                        s.Click("Main", "APP027Cb2")
+                        For i As Integer = 1 To 3
+                            Raise(s.Control("Cx_cg", "ComboBox" & i), "OnEnter", EventArgs.Empty)
+                        Next
+                        Assert.Equal("钢厂", s.Control("Cx_cg", "ComboBox2").ComboList)
+                        Assert.Equal("钢板|钢管", s.Control("Cx_cg", "ComboBox3").ComboList)
+                        s.SetValue("Cx_cg", "ComboBox3", "钢管")
+                        Raise(s.Control("Cx_cg", "ComboBox4"), "OnEnter", EventArgs.Empty)
+                        Assert.Equal("B2", s.Control("Cx_cg", "ComboBox4").ComboList)
+                        s.SetValue("Cx_cg", "ComboBox3", Nothing)
+                        s.SetValue("Cx_cg", "ComboBox2", "钢厂")
+                        s.Click("Cx_cg", "Button1")
+                        Dim t = Grid(s, "APP027Table1")
+                        Assert.Equal({"钢板", "钢管"}, t.Rows.Select(Function(r) CStr(r("品名"))))
+                        s.Click("Cx_cg", "Button2")
+                        Assert.Equal(350.0, CDbl(t.Rows.Last()("金额")))
+                        s.Click("Main", "APP027Cb1")
+                        Assert.Contains("钢管", Sheet(s, "采购明细账.xls"))
+                        s.Click("Cx_cg", "Button3")
+                        Assert.Null(s.Control("Cx_cg", "ComboBox2").Value)
+                    End Sub)
+    End Sub
+End Class
