@@ -10,9 +10,7 @@ Public Class PurchasingTests
 
     ''' <summary>Raises a protected event method of a WinForms control, as the user's action does.</summary>
     Private Shared Sub Raise(ByVal c As Object, ByVal method As String, ByVal e As EventArgs)
-        Dim m = GetType(DataGridView).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing)
-        If m Is Nothing Then m = GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance)
-        m.Invoke(c, {e})
+        c.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(c, {e})
         Application.DoEvents()
     End Sub
 
@@ -41,7 +39,7 @@ Public Class PurchasingTests
         s.SetValue("Main", "APP005TextBox210", "CG1")
         s.SetValue("Main", "APP005ComboBox210", "钢厂")
         s.SetValue("Main", "APP005ComboBox211", "一厂")
-        Dim t2 = Grid(s, "APP005Table2"), g2 = s.Control("Main", "APP005Table2")
+        Dim t2 = Grid(s, "APP005Table2") : Dim g2 As DataGridView = s.Control("Main", "APP005Table2")
         For i As Integer = 0 To 1
             s.Click("Main", "APP005Cb7")
             Dim col As Integer = g2.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index
@@ -126,7 +124,7 @@ Public Class PurchasingTests
                         s.Click("Main", "APP005Cb10")
                         Assert.Equal("记账完毕!", s.Messages.Last())
                         Assert.Equal("7|3", String.Join("|", s.Query("select 当前库存 from 产品表 order by _Identify").Rows.Cast(Of System.Data.DataRow).Select(Function(r) r(0))))
-                        Assert.Equal(1L, s.Scalar("select 记账标志 from 单据主表 where 单据编号 = 'CG1'"))
+                        Assert.True(CBool(s.Scalar("select 记账标志 from 单据主表 where 单据编号 = 'CG1'")))
                         s.Click("Main", "APP005Cb6")
                         s.Click("Main", "APP005Cb11")
                         Assert.Equal("单据已记账,无法删除!", s.Messages.Last())
@@ -232,7 +230,7 @@ Public Class PurchasingTests
     Public Sub PurchaseLedgerPicksListsGroupsAndClears()
         Session.Run(Sub(s)
                         s.Login()
-                        Supplier(s, "钢厂", 0)
+                        Supplier(s, "钢厂", 100)
                         Order(s)
                         s.Click("Main", "APP005Cb9")
                         s.Form("Main").OpenPage("APP027")

@@ -108,8 +108,8 @@ Namespace Foxtable.WinForm
                 If v Is Nothing Then
                     Checked = False
                 Else
-                    MyBase.Value = CDate(v)
                     Checked = True
+                    MyBase.Value = CDate(v)
                 End If
             End Set
         End Property

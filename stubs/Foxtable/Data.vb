@@ -222,6 +222,12 @@ Namespace Foxtable
             For Each c As System.Data.DataColumn In Base.Columns
                 If c.DataType Is GetType(Boolean) AndAlso c.Expression = "" Then r(c) = False
             Next
+            ' A column's default value from the definition (default="单据类型=2,…").
+            If Def IsNot Nothing AndAlso Def.@default IsNot Nothing Then
+                For Each pair As String In Def.@default.Split(","c)
+                    r(pair.Split("="c)(0)) = pair.Split("="c)(1)
+                Next
+            End If
             Dim row As New DataRow(Me, r)
             If Def IsNot Nothing AndAlso Def.@DataRowAdding IsNot Nothing Then Invoke(Def.@DataRowAdding, New DataRowEventArgs With {.DataRow = row})
             Base.Rows.Add(r)

@@ -57,10 +57,13 @@ Namespace Foxtable
 
         ''' <summary>Shows the DataTable's current rows (dropping a subtotal view).</summary>
         Friend Sub Rebind()
+            Dim schema As Boolean = View IsNot Nothing AndAlso View.Table IsNot DataTable.Base
             If View Is Nothing OrElse View.Table IsNot DataTable.Base Then
                 View = New DataView(DataTable.Base, If(View Is Nothing, "", View.RowFilter), If(View Is Nothing, "", View.Sort), DataViewRowState.CurrentRows)
             End If
             Source.DataSource = View
+            ' A new Base may bring other columns: bind the grid again so that it shows them.
+            If schema AndAlso Grid.DataSource Is Source Then Grid.DataSource = Nothing : Grid.DataSource = Source
         End Sub
 
         Public Property Filter As String
@@ -145,12 +148,13 @@ Namespace Foxtable
             Dim shown As System.Data.DataTable = View.ToTable()
             For Each g As SubtotalGroup In SubtotalGroups
                 Dim result As System.Data.DataTable = shown.Clone()
+                Dim head As System.Data.DataColumn = result.Columns.Cast(Of System.Data.DataColumn).First(Function(c) c.ColumnName <> "_Identify")
+                If head.DataType IsNot GetType(String) Then head.DataType = GetType(Object)
                 Dim keys As IEnumerable(Of Object) = If(g.GroupOn = "*", {CObj("*")}, shown.Rows.Cast(Of System.Data.DataRow).Select(Function(r) r(g.GroupOn)).Distinct())
                 For Each k As Object In keys.ToList()
                     Dim members As List(Of System.Data.DataRow) = shown.Rows.Cast(Of System.Data.DataRow).Where(Function(r) g.GroupOn = "*" OrElse Equals(r(g.GroupOn), k)).ToList()
                     Dim total As System.Data.DataRow = result.NewRow()
-                    Dim first As System.Data.DataColumn = result.Columns.Cast(Of System.Data.DataColumn).First(Function(c) c.ColumnName <> "_Identify")
-                    If first.DataType Is GetType(String) Then total(first) = g.Caption
+                    total(head) = g.Caption
                     For Each c As String In g.TotalOn.Split(","c)
                         Dim values As IEnumerable(Of Double) = members.Where(Function(r) Not r.IsNull(c)).Select(Function(r) CDbl(r(c)))
                         total(c) = If(g.Aggregate = AggregateEnum.Count, values.Count(), values.Sum())
