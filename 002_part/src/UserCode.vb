@@ -300,7 +300,6 @@ Partial Public Module UserCode
         Foxtable.GlobalProperties.Vars.Var("Pgrid") = "供方档案"
         Dim frm = Foxtable.GlobalProperties.Forms("Main")
         Dim sc As Foxtable.WinForm.SplitContainer = frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "SplitContainer1")
-        If frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "Table1").Table.Current Is Nothing Then Exit Function
         Dim ctrls_() As String = "TextBox1,TextBox2,TextBox3,TextBox4,TextBox5,TextBox6,NumericComboBox1,CheckBox1".Split(",")
         Dim cols_() As String = "客户名称,客户地址,老板,电话,手机,备注,期初金额,启用".Split(",")
         For i As Integer = 0 To ctrls_.Length - 1
