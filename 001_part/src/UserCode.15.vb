@@ -7,12 +7,12 @@ Partial Public Module UserCode
 
         ' = Nothing is also true for an empty string, so a blank product name clears the spec
         ' list.
-        If e.Form.Controls("ComboBox3").value = Nothing Then
+        If e.Form.Controls("ComboBox2").value = Nothing Then
             e.Sender.Combolist = Nothing
         Else
             Dim Sql As New SQLCommand
             Sql.ConnectionName = "erp"
-            Sql.CommandText = "select 规格型号 from {产品表} where 产品类别 = '产成品'and 产品名称 = '" & Replace(CStr(e.Form.Controls("ComboBox3").value), "'", "''") & "'"
+            Sql.CommandText = "select 规格型号 from {产品表} where 产品类别 = '产成品'and 产品名称 = '" & Replace(CStr(e.Form.Controls("ComboBox2").value), "'", "''") & "'"
             Dim DT As DataTable = Sql.ExecuteReader
             e.Sender.Combolist = DT.GetComboListString("规格型号")
         End If

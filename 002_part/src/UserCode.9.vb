@@ -196,7 +196,7 @@ Partial Public Module UserCode
         Dim ArrItemName() As String = str2.Split(",")
         Dim i As Integer
         For i = 0 To ArrControlName.Length - 1
-            If Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).value = Nothing Then
+            If Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).value Is Nothing Then
                 Windows.Forms.MessageBox.Show("请填写" & ArrItemName(i) & "!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).Select()
                 Return Nothing
@@ -243,6 +243,66 @@ Partial Public Module UserCode
         SplitContainer1.Panel1.Collapsed = True
         ' Discards every unsaved edit in the table, not only the current row.
         Main.Controls(GlobalProperties.Vars.Var("Pcode") & "Table1").Table.DataTable.RejectChanges()
+    End Function
+
+    '新增产品
+    Function AAPP020CB2(ByVal Args() As Object)
+        GlobalProperties.Vars.Var("Pcode") = "APP020"
+        GlobalProperties.Vars.Var("Pgrid") = "产品库存"
+        Dim Main As WinForm.Form = GlobalProperties.Forms("Main")
+        Dim SplitContainer1 As WinForm.SplitContainer = Main.Controls(GlobalProperties.Vars.Var("Pcode") & "SplitContainer1")
+        Dim Panel1 As WinForm.Panel = Main.Controls(GlobalProperties.Vars.Var("Pcode") & "Panel1")
+        For Each c As String In "TextBox1,TextBox2,ComboBox1,TextBox3,NumericComboBox1,NumericComboBox2,TextBox4".Split(",")
+            Main.Controls(GlobalProperties.Vars.Var("Pcode") & c).BindingField = ""
+        Next
+        Panel1.ClearControl()  '清除所有控件
+        Main.Controls(GlobalProperties.Vars.Var("Pcode") & "ComboBox1").ComboList = GlobalProperties.DataTables("配置表").GetComboListString("值", "项目 = 'HPLB'")
+        For i As Integer = 1 To 5
+            Main.Controls(GlobalProperties.Vars.Var("Pcode") & "Cb" & i).Enabled = False
+        Next
+        Main.Controls(GlobalProperties.Vars.Var("Pcode") & "TreeView1").Enabled = False
+        SplitContainer1.Panel1.Collapsed = False
+        Main.Controls(GlobalProperties.Vars.Var("Pcode") & "flag").Value = "N"
+    End Function
+
+    '修改当前产品
+    Function AAPP020CB9(ByVal Args() As Object)
+        GlobalProperties.Vars.Var("Pcode") = "APP020"
+        GlobalProperties.Vars.Var("Pgrid") = "产品库存"
+        Dim Main As WinForm.Form = GlobalProperties.Forms("Main")
+        Dim SplitContainer1 As WinForm.SplitContainer = Main.Controls(GlobalProperties.Vars.Var("Pcode") & "SplitContainer1")
+        If Main.Controls(GlobalProperties.Vars.Var("Pcode") & "Table1").Table.Current Is Nothing Then Return Nothing
+        Dim ArrControlName() As String = "TextBox1,TextBox2,ComboBox1,TextBox3,NumericComboBox1,NumericComboBox2,TextBox4".Split(",")
+        Dim ArrItemName() As String = "产品名称,规格型号,产品类别,计量单位,单价,当前库存,备注".Split(",")
+        Main.Controls(GlobalProperties.Vars.Var("Pcode") & "ComboBox1").ComboList = GlobalProperties.DataTables("配置表").GetComboListString("值", "项目 = 'HPLB'")
+        '控件绑定到当前行
+        For i As Integer = 0 To ArrControlName.Length - 1
+            Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).BindingField = "Main_" & GlobalProperties.Vars.Var("Pcode") & "Table1." & ArrItemName(i)
+        Next
+        For i As Integer = 1 To 5
+            Main.Controls(GlobalProperties.Vars.Var("Pcode") & "Cb" & i).Enabled = False
+        Next
+        Main.Controls(GlobalProperties.Vars.Var("Pcode") & "TreeView1").Enabled = False
+        SplitContainer1.Panel1.Collapsed = False
+        Main.Controls(GlobalProperties.Vars.Var("Pcode") & "flag").Value = "Y"
+    End Function
+
+    '生成类别树
+    Function AAPP020TREE(ByVal Args() As Object)
+        Dim S1 As TreeView = GlobalProperties.Forms("Main").Controls("APP020TreeView1").basecontrol
+        S1.Nodes.Clear()
+        Dim Hj2 As TreeNode = S1.Nodes.Add("A", "全部类别")
+        For Each R As DataRow In GlobalProperties.DataTables("配置表").Select("项目 = 'HPLB'")
+            Hj2.Nodes.Add(R("值"), R("值"))
+        Next
+    End Function
+
+    '按类别筛选
+    Function AAPP020TREEVIEW1(ByVal Args() As Object)
+        Dim Main As WinForm.Form = GlobalProperties.Forms("Main")
+        Dim Node As TreeNode = Main.Controls("APP020TreeView1").basecontrol.SelectedNode
+        If Node Is Nothing Then Return Nothing
+        Main.Controls("APP020Table1").Table.Filter = If(Node.Level = 0, "", "产品类别 = '" & Node.Name.Replace("'", "''") & "'")
     End Function
 
     '选择供应商

@@ -19,6 +19,19 @@ Namespace Foxtable.WinForm
                 Return Me
             End Get
         End Property
+
+        ''' <summary>The "Table.列" this box is bound to; setting it binds (empty: unbinds).</summary>
+        Public Property BindingField As String
+            Get
+                Return Field
+            End Get
+            Set(ByVal v As String)
+                Field = v
+                Link = Binding.Attach(Link, Me, v)
+            End Set
+        End Property
+        Private Field As String
+        Private Link As Binding
     End Class
 
     ''' <summary>A box for numbers: Value is a Double, or Nothing while empty.</summary>
@@ -63,6 +76,19 @@ Namespace Foxtable.WinForm
                 Text = If(v Is Nothing, "", CStr(v))
             End Set
         End Property
+
+        ''' <summary>The "Table.列" this box is bound to; setting it binds (empty: unbinds).</summary>
+        Public Property BindingField As String
+            Get
+                Return Field
+            End Get
+            Set(ByVal v As String)
+                Field = v
+                Link = Binding.Attach(Link, Me, v)
+            End Set
+        End Property
+        Private Field As String
+        Private Link As Binding
 
         ''' <summary>The items, separated by |.</summary>
         Public Property ComboList As String

@@ -222,6 +222,12 @@ Namespace Foxtable
             For Each c As System.Data.DataColumn In Base.Columns
                 If c.DataType Is GetType(Boolean) AndAlso c.Expression = "" Then r(c) = False
             Next
+            If Def IsNot Nothing AndAlso Def.@default IsNot Nothing Then
+                ' Column default values of this table, "列:值,列:值".
+                For Each d As String In Def.@default.Split(","c)
+                    r(d.Split(":"c)(0)) = d.Split(":"c)(1)
+                Next
+            End If
             Dim row As New DataRow(Me, r)
             If Def IsNot Nothing AndAlso Def.@DataRowAdding IsNot Nothing Then Invoke(Def.@DataRowAdding, New DataRowEventArgs With {.DataRow = row})
             Base.Rows.Add(r)

@@ -67,6 +67,9 @@ Namespace Foxtable.WinForm
             If Loaded Then Return
             Loaded = True
             If Def.@AfterLoad IsNot Nothing Then Invoke(Def.@AfterLoad, New FormEventArgs(Me))
+            For Each f As String In Def.Descendants().Select(Function(d) d.@load).Where(Function(v) v IsNot Nothing).ToList()
+                Functions.Execute(f)
+            Next
         End Sub
 
         ''' <summary>Opens this form as the drop-down of a box or grid cell.</summary>
@@ -208,7 +211,11 @@ Namespace Foxtable.WinForm
         Private Sub Wire(ByVal c As System.Windows.Forms.Control, ByVal x As XElement)
             Dim h As String = x.@Click
             If h IsNot Nothing Then AddHandler c.Click, Sub() Invoke(h, New ControlEventArgs(Me, c))
-            If x.@function IsNot Nothing Then AddHandler c.Click, Sub() Functions.Execute(x.@function)
+            If x.@function IsNot Nothing AndAlso TypeOf c Is TreeView Then
+                AddHandler CType(c, TreeView).AfterSelect, Sub() Functions.Execute(x.@function)
+            ElseIf x.@function IsNot Nothing Then
+                AddHandler c.Click, Sub() Functions.Execute(x.@function)
+            End If
             If x.@open IsNot Nothing Then AddHandler c.Click, Sub() Forms("Main").OpenPage(x.@open)
             If x.@form IsNot Nothing AndAlso TypeOf c Is Button Then AddHandler c.Click, Sub() Forms(x.@form).Show()
             If x.@Enter IsNot Nothing Then AddHandler c.Enter, Sub() Invoke(x.@Enter, New ControlEventArgs(Me, c))
@@ -310,6 +317,18 @@ Namespace Foxtable.WinForm
             Control.Value = If(r Is Nothing, Nothing, r(Column))
             Busy = False
         End Sub
+
+        ''' <summary>Binds a control to "Table.列" of Tables (e.g. Main_APP020Table1.产品名称); empty unbinds.</summary>
+        Friend Shared Function Attach(ByVal old As Binding, ByVal control As System.Windows.Forms.Control, ByVal field As String) As Binding
+            If old IsNot Nothing Then
+                RemoveHandler old.Table.Source.CurrentChanged, AddressOf old.Show
+                RemoveHandler old.Table.Source.ListChanged, AddressOf old.Show
+                RemoveHandler control.TextChanged, AddressOf old.Write
+            End If
+            If String.IsNullOrEmpty(field) Then Return Nothing
+            Dim i As Integer = field.LastIndexOf("."c)
+            Return New Binding(Tables(field.Substring(0, i)), field.Substring(i + 1), control)
+        End Function
 
         Private Sub Write()
             If Busy Then Return
