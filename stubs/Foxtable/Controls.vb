@@ -124,12 +124,15 @@ Namespace Foxtable.WinForm
                 Return If(Checked, CObj(MyBase.Value.Date), Nothing)
             End Get
             Set(ByVal v As Object)
+                Dim before As Object = Value
                 If v Is Nothing Then
                     Checked = False
                 Else
-                    MyBase.Value = CDate(v)
                     Checked = True
+                    MyBase.Value = CDate(v)
                 End If
+                ' Checking or unchecking the box changes Value too.
+                If Not Equals(before, Value) Then OnValueChanged(EventArgs.Empty)
             End Set
         End Property
     End Class
