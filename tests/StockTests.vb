@@ -92,9 +92,8 @@ Public Class StockTests
                         Assert.Contains("当前合计:  3种产品.", s.Messages.Last())
                     End Sub)
     End Sub
-    ''' <summary>APP021: a new receipt with date, number and plant, and a line of qty of product name/spec.</summary>
+    ''' <summary>APP021's open receipt gets date, number and plant, and a line of qty of product name/spec.</summary>
     Private Shared Sub NewReceipt(ByVal s As Session, ByVal number As String, Optional ByVal name As String = "螺钉", Optional ByVal spec As String = "M6", Optional ByVal qty As Object = 10)
-        s.Click("Main", "APP021Cb2")
         s.SetValue("Main", "APP021DateTimePicker210", #12/1/2026#)
         s.SetValue("Main", "APP021TextBox210", number)
         s.SetValue("Main", "APP021ComboBox210", "一厂")
@@ -108,6 +107,7 @@ Public Class StockTests
         Session.Run(Sub(s)
                         Prepare(s)
                         s.Form("Main").OpenPage("APP021")
+                        s.Click("Main", "APP021Cb2")
                         NewReceipt(s, "R1")
                         Dim g As Foxtable.WinForm.Table = s.Control("Main", "APP021Table2")
                         Dim col As Integer = g.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index
@@ -162,6 +162,7 @@ Public Class StockTests
         Session.Run(Sub(s)
                         Prepare(s)
                         s.Form("Main").OpenPage("APP021")
+                        s.Click("Main", "APP021Cb2")
                         NewReceipt(s, "R1", "螺钉", "M8", 7)
                         s.Click("Main", "APP021Cb10")
                         Assert.Equal("单据未保存,请先保存单据!", s.Messages.Last())
@@ -180,6 +181,36 @@ Public Class StockTests
                         s.Click("Main", "APP021Cb11")
                         Assert.Equal("单据已记账,无法删除!", s.Messages.Last())
                         Assert.Equal(1L, s.Scalar("select count(*) from 单据子表"))
+                    End Sub)
+    End Sub
+    <Fact>
+    Public Sub LedgerLinesGroupedClearedExportedPrinted()
+        Session.Run(Sub(s)
+                        Prepare(s)
+                        s.Form("Main").OpenPage("APP021")
+                        s.Click("Main", "APP021Cb2")
+                        NewReceipt(s, "R1")
+                        s.Click("Main", "APP021Cb9")
+                        NewReceipt(s, "R2", "螺钉", "M8", 7)
+                        s.Click("Main", "APP021Cb9")
+                        s.Form("Main").OpenPage("APP022")
+                        s.Click("Main", "APP022Cb2")
+                        Dim t As Foxtable.Table = Grid(s, "APP022Table1")
+                        Dim shown = Function(cols As String) String.Join("|", t.Rows.Select(Function(r) String.Join(",", cols.Split(","c).Select(Function(c) r(c)))))
+                        s.Click("Cx_rk", "Button2")
+                        Assert.Equal("螺钉,M6,10|螺钉,M8,7|总计,,17", shown("品名,规格,数量"))
+                        s.SetValue("Cx_rk", "ComboBox1", "一厂")
+                        s.SetValue("Cx_rk", "ComboBox3", "M8")
+                        s.Click("Cx_rk", "Button1")
+                        Assert.Equal("R2,一厂,螺钉,M8,个,7", shown("单据编号,分厂,品名,规格,单位,数量"))
+                        s.Click("Cx_rk", "Button3")
+                        Assert.Null(s.Control("Cx_rk", "ComboBox3").Value)
+                        s.Click("Cx_rk", "Button1")
+                        Assert.Equal(2, t.Rows.Count)
+                        s.Click("Main", "APP022Cb1")
+                        Assert.Contains("open: " & s.Folder & "Reports\入库明细账.xls", s.Output.ToString())
+                        s.Click("Main", "APP022Cb3")
+                        Assert.Contains("R2" & vbTab & "一厂" & vbTab & "螺钉" & vbTab & "M8" & vbTab & "个" & vbTab & "7", s.Messages.Last())
                     End Sub)
     End Sub
 End Class
