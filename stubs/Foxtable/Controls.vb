@@ -71,6 +71,13 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
+        Private Bound As Binding
+        Public WriteOnly Property BindingField As String
+            Set(ByVal v As String)
+                Bound = Binding.Rebind(Bound, v, Me)
+            End Set
+        End Property
+
         ''' <summary>The items, separated by |.</summary>
         Public Property ComboList As String
             Get
@@ -105,12 +112,15 @@ Namespace Foxtable.WinForm
                 Return If(Checked, CObj(MyBase.Value.Date), Nothing)
             End Get
             Set(ByVal v As Object)
+                Dim before As Object = Value
                 If v Is Nothing Then
                     Checked = False
                 Else
                     Checked = True
                     MyBase.Value = CDate(v)
                 End If
+                ' Checking or unchecking the box changes Value too.
+                If Not Equals(before, Value) Then OnValueChanged(EventArgs.Empty)
             End Set
         End Property
     End Class

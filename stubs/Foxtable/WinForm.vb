@@ -67,6 +67,9 @@ Namespace Foxtable.WinForm
             If Loaded Then Return
             Loaded = True
             If Def.@AfterLoad IsNot Nothing Then Invoke(Def.@AfterLoad, New FormEventArgs(Me))
+            For Each f As String In Def.Descendants().Select(Function(d) d.@load).Where(Function(v) v IsNot Nothing).ToList()
+                Functions.Execute(f)
+            Next
         End Sub
 
         ''' <summary>Opens this form as the drop-down of a box or grid cell.</summary>
@@ -134,7 +137,7 @@ Namespace Foxtable.WinForm
             Dim c As System.Windows.Forms.Control
             Select Case x.Name.LocalName
                 Case "Label" : c = New Label With {.AutoSize = True, .Padding = New Padding(0, 6, 0, 0)}
-                Case "TextBox" : c = New TextBox With {.UseSystemPasswordChar = (x.@password = "true"), .Multiline = (x.@multiline = "true")}
+                Case "TextBox" : c = New TextBox With {.PasswordChar = If(x.@password = "true", "*"c, Nothing), .Multiline = (x.@multiline = "true")}
                 Case "NumericComboBox" : c = New NumericComboBox
                 Case "ComboBox" : c = New ComboBox With {.ComboList = x.@list}
                 Case "DateTimePicker" : c = New DateTimePicker
@@ -208,7 +211,11 @@ Namespace Foxtable.WinForm
         Private Sub Wire(ByVal c As System.Windows.Forms.Control, ByVal x As XElement)
             Dim h As String = x.@Click
             If h IsNot Nothing Then AddHandler c.Click, Sub() Invoke(h, New ControlEventArgs(Me, c))
-            If x.@function IsNot Nothing Then AddHandler c.Click, Sub() Functions.Execute(x.@function)
+            If x.@function IsNot Nothing AndAlso TypeOf c Is TreeView Then
+                AddHandler CType(c, TreeView).AfterSelect, Sub() Functions.Execute(x.@function)
+            ElseIf x.@function IsNot Nothing Then
+                AddHandler c.Click, Sub() Functions.Execute(x.@function)
+            End If
             If x.@open IsNot Nothing Then AddHandler c.Click, Sub() Forms("Main").OpenPage(x.@open)
             If x.@form IsNot Nothing AndAlso TypeOf c Is Button Then AddHandler c.Click, Sub() Forms(x.@form).Show()
             If x.@Enter IsNot Nothing Then AddHandler c.Enter, Sub() Invoke(x.@Enter, New ControlEventArgs(Me, c))
