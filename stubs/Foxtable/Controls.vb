@@ -232,6 +232,12 @@ Namespace Foxtable.WinForm
                 Return New TabPageList(Me)
             End Get
         End Property
+
+        Public Shadows ReadOnly Property TabPages(ByVal index As Integer) As TabPage
+            Get
+                Return MyBase.TabPages(index)
+            End Get
+        End Property
     End Class
 
     Public Class TabPageList

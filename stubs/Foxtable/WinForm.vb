@@ -226,7 +226,6 @@ Namespace Foxtable.WinForm
                                                   End Sub
                 Else
                     AddHandler c.DoubleClick, Sub() Invoke(x.@DoubleClick, New ControlEventArgs(Me, c))
-                    AddHandler c.MouseDoubleClick, Sub() Invoke(x.@DoubleClick, New ControlEventArgs(Me, c))
                 End If
             End If
             If x.@BeforeShowContextMenu IsNot Nothing Then
