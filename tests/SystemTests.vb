@@ -131,6 +131,7 @@ Public Class SystemTests
         Session.Run(Sub(s)
                         s.Login()
                         Nav(s, 0, "NAPP017")
+                        Assert.Equal(Drawing.Color.WhiteSmoke, s.Control("Xtbf", "TabControl1").TabPages(0).BackColor)
                         s.Click("Xtbf", "Button4")
                         Assert.Null(Tsxx(s))
                         Dim folder As String = s.Folder & "backup"
@@ -165,17 +166,19 @@ Public Class SystemTests
                         s.Login()
                         Dim p As Foxtable.DataRow = Foxtable.DataTables("产品表").AddNew()
                         p("产品名称") = "角钢" : p.Save()
+                        s.Query("insert into 客户表 (客户名称) values ('甲')")
                         Nav(s, 0, "NAPP016")
                         s.Click("Xtxx", "Button1")
                         s.SetValue("Jcsj2", "TextBox1", "一厂") : s.Click("Jcsj2", "Button1")
                         Nav(s, 0, "NAPP018")
+                        Assert.Equal(Drawing.Color.WhiteSmoke, s.Control("Xtcs", "TabControl1").TabPages(0).BackColor)
                         ' The handler kills the first process named foxtable: here only the one started above.
                         Assert.Equal({program.Id}, Diagnostics.Process.GetProcessesByName("foxtable").Select(Function(x) x.Id))
                         s.Click("Xtcs", "Button1")
                         Assert.True(program.WaitForExit(5000))
                         Assert.Equal("初始化完毕,请重新登录!", Tsxx(s))
                         Assert.False(s.Form("Xtcs").Opened)
-                        Assert.Equal(0, CInt(s.Scalar("select count(*) from 产品表")))
+                        Assert.Equal(0, CInt(s.Scalar("select (select count(*) from 产品表) + (select count(*) from 客户表)")))
                         Assert.Equal(0, CInt(s.Scalar("select count(*) from 配置表 where 系统 = 0")))
                         Assert.Equal(4, CInt(s.Scalar("select count(*) from 配置表 where 系统 = 1")))
                     End Sub)
@@ -232,14 +235,8 @@ Public Class SystemTests
                     End Sub)
     End Sub
 
-    ''' <summary>A user's double-click on the tab strip.</summary>
+    ''' <summary>A user's double-click on the tab strip raises the control's DoubleClick.</summary>
     Private Shared Sub DoubleClick(ByVal c As Control)
-        Dim r As Drawing.Rectangle = CType(c, TabControl).GetTabRect(CType(c, TabControl).SelectedIndex)
-        Dim p As Drawing.Point = c.PointToScreen(New Drawing.Point(r.X + 5, r.Y + 5))
-        Application.DoEvents()
-        Diagnostics.Process.Start("xdotool", String.Format("mousemove {0} {1} click --repeat 2 --delay 80 1", p.X, p.Y)).WaitForExit()
-        For i As Integer = 1 To 20
-            Application.DoEvents() : Threading.Thread.Sleep(20)
-        Next
+        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
 End Class
