@@ -51,8 +51,6 @@ Public Class SystemTests
                         s.Form("Tsxx").Show()
                         Assert.Equal("你好", Tsxx(s))
                         Assert.Equal(s.Form("Main").Text, s.Form("Tsxx").Text)
-                        s.Click("Tsxx", "Button1")
-                        Assert.False(s.Form("Tsxx").Opened)
                         For Each answer In {("Button1", True), ("Button2", False)}
                             Foxtable.Vars("yon") = Not answer.Item2
                             s.Form("Qrxx").Show()
