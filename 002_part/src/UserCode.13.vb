@@ -128,6 +128,20 @@ Partial Public Module UserCode
         Functions.Execute("APP024Cb7")
     End Function
 
+    Function AAPP024CB2(ByVal Args() As Object)
+        Vars("Pcode") = "APP024"
+        Vars("Pgrid") = "收款业务"
+        Dim fm = Forms("Main")
+        Dim sp = fm.Controls(Vars("Pcode") & "SplitContainer1")
+        Dim pl = fm.Controls(Vars("Pcode") & "Panel1")
+        pl.ClearControl()
+        For i As Integer = 1 To 4
+            fm.Controls(Vars("Pcode") & "Cb" & i).Enabled = False
+        Next
+        fm.Controls(Vars("Pcode") & "flag").Value = "N"
+        sp.Panel1.Collapsed = False
+    End Function
+
     Function AAPP024CB7(ByVal Args() As Object)
         Vars("Pcode") = "APP024"
         Vars("Pgrid") = "收款业务"

@@ -26,6 +26,59 @@ Partial Public Module UserCode
 			Forms("Main").Controls(Vars.Var("Pcode") & "Table1").Table.DataTable.RejectChanges()
 		End Function
 
+		Public Function AAPP007CB2(ByVal ParamArray Args() As Object)
+			Vars.Var("Pcode") = "APP007"
+			Vars.Var("Pgrid") = "客户档案"
+			Dim sp As WinForm.SplitContainer = Forms("Main").Controls(Vars.Var("Pcode") & "SplitContainer1")
+			Dim p As WinForm.Panel = Forms("Main").Controls(Vars.Var("Pcode") & "Panel1")
+			For Each c As String In "TextBox1,TextBox2,ComboBox1,TextBox3,TextBox4,TextBox5,TextBox6,NumericComboBox1,CheckBox1".Split(",")
+				Forms("Main").Controls(Vars.Var("Pcode") & c).BindingField = ""
+			Next
+			p.ClearControl()
+			For i As Integer = 1 To 5
+				Forms("Main").Controls(Vars.Var("Pcode") & "Cb" & i).Enabled = False
+			Next
+			Forms("Main").Controls(Vars.Var("Pcode") & "TreeView1").Enabled = False
+			Forms("Main").Controls(Vars.Var("Pcode") & "flag").Value = "N"
+			sp.Panel1.Collapsed = False
+		End Function
+
+		Public Function AAPP007CB8(ByVal ParamArray Args() As Object)
+			Vars.Var("Pcode") = "APP007"
+			Vars.Var("Pgrid") = "客户档案"
+			Dim tb As Table = Forms("Main").Controls(Vars.Var("Pcode") & "Table1").Table
+			If tb.Current Is Nothing Then Return Nothing
+			Functions.Execute("APP007Cb2")
+			' The panel's controls edit the current customer row; Cb6 with flag Y saves it.
+			Dim s() As String = "TextBox1,TextBox2,ComboBox1,TextBox3,TextBox4,TextBox5,TextBox6,NumericComboBox1,CheckBox1".Split(",")
+			Dim s2() As String = "客户名称,客户地址,业务员,老板,电话,手机,备注,期初金额,启用".Split(",")
+			For i As Integer = 0 To s.Length - 1
+				Forms("Main").Controls(Vars.Var("Pcode") & s(i)).BindingField = tb.Name & "." & s2(i)
+			Next
+			Forms("Main").Controls(Vars.Var("Pcode") & "flag").Value = "Y"
+		End Function
+
+		' Main's AfterLoad: the customer tree as Jcsj11 builds it.
+		Public Function AAPP007TREE(ByVal ParamArray Args() As Object)
+			Dim S1 As System.Windows.Forms.TreeView = Forms("Main").Controls("APP007TreeView1").basecontrol
+			S1.Nodes.Clear()
+			Dim Hj2 As System.Windows.Forms.TreeNode = S1.Nodes.Add("A", "全部客户")
+			For Each R As DataRow In DataTables("配置表").Select("项目 = 'Ywry'")
+				Hj2.Nodes.Add(R("值"), R("值"))
+			Next
+		End Function
+
+		' APP007TreeView1's AfterSelectNode: a 业务员 node filters the customers, the root shows all.
+		Public Function AAPP007TREEVIEW1(ByVal ParamArray Args() As Object)
+			Dim nd As System.Windows.Forms.TreeNode = Forms("Main").Controls("APP007TreeView1").basecontrol.SelectedNode
+			Dim tb As Table = Forms("Main").Controls("APP007Table1").Table
+			If nd Is Nothing OrElse nd.Level = 0 Then
+				tb.Filter = ""
+			Else
+				tb.Filter = "业务员 = '" & Replace(nd.Text, "'", "''") & "'"
+			End If
+		End Function
+
 		Public Function AAPP009CB1(ByVal ParamArray Args() As Object)
 			Forms("Cx_xsd").Show()
 		End Function

@@ -5,6 +5,17 @@ Namespace Foxtable.WinForm
     Public Class TextBox
         Inherits System.Windows.Forms.TextBox
 
+        Private Bound As Binding
+        ''' <summary>"Tables-name.column": the control edits that column of the grid's current row; "" unbinds.</summary>
+        Public Property BindingField As String
+            Get
+                Return If(Bound Is Nothing, "", Bound.Field)
+            End Get
+            Set(ByVal v As String)
+                Bound = Binding.Rebind(Bound, Me, v)
+            End Set
+        End Property
+
         Public Overridable Property Value As Object
             Get
                 Return If(Text = "", Nothing, Text)
@@ -54,6 +65,17 @@ Namespace Foxtable.WinForm
 
     Public Class ComboBox
         Inherits System.Windows.Forms.ComboBox
+
+        Private Bound As Binding
+        ''' <summary>"Tables-name.column": the control edits that column of the grid's current row; "" unbinds.</summary>
+        Public Property BindingField As String
+            Get
+                Return If(Bound Is Nothing, "", Bound.Field)
+            End Get
+            Set(ByVal v As String)
+                Bound = Binding.Rebind(Bound, Me, v)
+            End Set
+        End Property
 
         Public Property Value As Object
             Get
@@ -110,6 +132,17 @@ Namespace Foxtable.WinForm
 
     Public Class CheckBox
         Inherits System.Windows.Forms.CheckBox
+
+        Private Bound As Binding
+        ''' <summary>"Tables-name.column": the control edits that column of the grid's current row; "" unbinds.</summary>
+        Public Property BindingField As String
+            Get
+                Return If(Bound Is Nothing, "", Bound.Field)
+            End Get
+            Set(ByVal v As String)
+                Bound = Binding.Rebind(Bound, Me, v)
+            End Set
+        End Property
 
         Public Property Value As Object
             Get

@@ -55,6 +55,8 @@ Namespace Foxtable
         Public Function Invoke(ByVal name As String, ByVal ParamArray args() As Object) As Object
             Dim m As MethodInfo = Nothing
             If Not Methods.TryGetValue(name, m) Then Throw New MissingMethodException("UserCode", name)
+            ' An event that names a project function runs it as Functions.Execute(name, e).
+            If args.Length = 1 AndAlso Not TypeOf args(0) Is Object() AndAlso m.GetParameters().Length = 1 AndAlso m.GetParameters()(0).ParameterType Is GetType(Object()) Then args = {New Object() {args(0)}}
             Try
                 Return m.Invoke(Nothing, args)
             Catch ex As TargetInvocationException

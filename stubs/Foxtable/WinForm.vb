@@ -66,7 +66,10 @@ Namespace Foxtable.WinForm
         Private Sub Loading()
             If Loaded Then Return
             Loaded = True
-            If Def.@AfterLoad IsNot Nothing Then Invoke(Def.@AfterLoad, New FormEventArgs(Me))
+            If Def.@AfterLoad Is Nothing Then Return
+            For Each h As String In Def.@AfterLoad.Split(","c)
+                Invoke(h, New FormEventArgs(Me))
+            Next
         End Sub
 
         ''' <summary>Opens this form as the drop-down of a box or grid cell.</summary>
@@ -292,6 +295,20 @@ Namespace Foxtable.WinForm
         Private ReadOnly Column As String
         Private ReadOnly Control As Object
         Private Busy As Boolean
+        Public Field As String
+
+        ''' <summary>Drops a control's old binding and binds it to "Tables-name.column" (none when empty).</summary>
+        Public Shared Function Rebind(ByVal old As Binding, ByVal c As System.Windows.Forms.Control, ByVal field As String) As Binding
+            If old IsNot Nothing Then
+                RemoveHandler old.Table.Source.CurrentChanged, AddressOf old.Show
+                RemoveHandler old.Table.Source.ListChanged, AddressOf old.Show
+                RemoveHandler c.TextChanged, AddressOf old.Write
+                If TypeOf c Is System.Windows.Forms.CheckBox Then RemoveHandler CType(c, System.Windows.Forms.CheckBox).CheckedChanged, AddressOf old.Write
+            End If
+            If String.IsNullOrEmpty(field) Then Return Nothing
+            Dim i As Integer = field.LastIndexOf("."c)
+            Return New Binding(Tables(field.Substring(0, i)), field.Substring(i + 1), c) With {.Field = field}
+        End Function
 
         Public Sub New(ByVal table As Foxtable.Table, ByVal column As String, ByVal control As System.Windows.Forms.Control)
             Me.Table = table : Me.Column = column : Me.Control = control

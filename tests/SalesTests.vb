@@ -1,0 +1,248 @@
+Imports Foxtable
+
+''' <summary>Sales: J13, J15, J22–J26.</summary>
+Public Class SalesTests
+    Private Shared Function Grid(s As Session, name As String) As Foxtable.Table
+        Return CType(s.Control("Main", name), Foxtable.WinForm.Table).Table
+    End Function
+
+    Private Shared Sub Customer(s As Session, name As String, ywy As String, amount As Double)
+        s.Click("Main", "APP007Cb2")
+        s.SetValue("Main", "APP007TextBox1", name)
+        s.SetValue("Main", "APP007ComboBox1", ywy)
+        s.SetValue("Main", "APP007NumericComboBox1", amount)
+        s.Click("Main", "APP007Cb6")
+    End Sub
+
+    Private Shared Sub Receipt(s As Session, ywy As String, site As String, amount As Double)
+        s.Click("Main", "APP024Cb2")
+        s.SetValue("Main", "APP024DateTimePicker1", #2026-03-01#)
+        s.SetValue("Main", "APP024ComboBox1", "现金")
+        s.SetValue("Main", "APP024ComboBox2", ywy)
+        s.SetValue("Main", "APP024ComboBox3", site)
+        s.SetValue("Main", "APP024NumericComboBox1", amount)
+        s.Click("Main", "APP024Cb6")
+    End Sub
+
+    ''' <summary>Slip S1 for 张三/工地A: 2 × 水泥 at 50, saved (Cb9) and selected.</summary>
+    Private Shared Sub Slip(s As Session)
+        s.Query("insert into 产品表 (产品名称,规格型号,产品类别,计量单位,当前库存) values ('水泥','P42','产成品','吨',10)")
+        s.Form("Main").OpenPage("APP009")
+        s.Click("Main", "APP009Cb2")
+        s.SetValue("Main", "APP009DateTimePicker210", #2026-03-01#)
+        s.SetValue("Main", "APP009TextBox210", "S1")
+        s.SetValue("Main", "APP009ComboBox210", "张三")
+        s.SetValue("Main", "APP009ComboBox211", "工地A")
+        s.SetValue("Main", "APP009ComboBox212", "一厂")
+        s.Click("Main", "APP009Cb7")
+        Dim line As Row = Grid(s, "APP009Table2").Current
+        line("品名") = "水泥" : line("规格") = "P42" : line("数量") = 2 : line("单价") = 50 : line("金额") = 100
+        s.Click("Main", "APP009Cb9")
+        Grid(s, "APP009Table1").Source.Position = 0
+        s.Click("Main", "APP009Cb3")
+    End Sub
+
+    <Fact>
+    Public Sub J22CustomersAddEditTreeExportPrint()
+        Session.Run(Sub(s)
+                        s.Login()
+                        s.Form("Main").OpenPage("APP007")
+                        s.Click("Main", "APP007Cb5")
+                        s.SetValue("Jcsj11", "TextBox1", "张三")
+                        s.Click("Jcsj11", "Button1")
+                        Customer(s, "工地A", "张三", 1000)
+                        Customer(s, "工地B", "张三", 500)
+                        Customer(s, "工地C", "李四", 300)
+                        Assert.Equal({1000.0, 1500.0}, s.Query("select 一级结余 from 应收应付 where 一级单位 = '张三'").Rows.Cast(Of System.Data.DataRow).Select(Function(r) CDbl(r(0))))
+                        s.Click("Main", "APP007Cb1")
+                        Dim t = Grid(s, "APP007Table1")
+                        t.Source.Position = 1
+                        s.Click("Main", "APP007Cb8")
+                        Assert.Equal("工地B", s.Control("Main", "APP007TextBox1").Value)
+                        Assert.False(CType(s.Control("Main", "APP007Cb1"), Button).Enabled)
+                        s.SetValue("Main", "APP007TextBox2", "北路1号")
+                        s.Click("Main", "APP007Cb6")
+                        Assert.Equal("北路1号", s.Scalar("select 客户地址 from 客户表 where 客户名称 = '工地B'"))
+                        Dim tree As TreeView = CType(s.Control("Main", "APP007TreeView1"), TreeView)
+                        Assert.Equal({"张三"}, tree.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+                        tree.SelectedNode = tree.Nodes(0).Nodes(0)
+                        Assert.Equal(2, t.Rows.Count)
+                        tree.SelectedNode = tree.Nodes(0)
+                        Assert.Equal(3, t.Rows.Count)
+                        s.Click("Main", "APP007Cb3")
+                        Assert.Contains("客户", s.Output.ToString())
+                        s.Click("Main", "APP007Cb4")
+                        Assert.Contains("北路1号", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J23SalesSlipSaveRefusals()
+        Session.Run(Sub(s)
+                        s.Login()
+                        s.Form("Main").OpenPage("APP009")
+                        s.Click("Main", "APP009Cb2")
+                        Dim boxes = {"DateTimePicker210", "TextBox210", "ComboBox210", "ComboBox211", "ComboBox212"}
+                        Dim values() As Object = {#2026-03-01#, "S1", "张三", "工地A", "一厂"}
+                        For i = 0 To 4
+                            s.Click("Main", "APP009Cb9")
+                            s.SetValue("Main", "APP009" & boxes(i), values(i))
+                        Next
+                        s.Click("Main", "APP009Cb9")
+                        s.Click("Main", "APP009Cb7")
+                        s.Click("Main", "APP009Cb9")
+                        Assert.Equal({"请填写销售单日期!", "请填写销售单编号!", "请填写业务员!", "请填写工地名称!", "请填写分厂!", "无效单据,请填写单据明细!", "请检查品名或数量是否有未填写情况!"}, s.Messages)
+                        Grid(s, "APP009Table2").Current("品名") = "水泥"
+                        Grid(s, "APP009Table2").Current("数量") = 1
+                        s.Click("Main", "APP009Cb9")
+                        Assert.Equal(1L, s.Scalar("select count(*) from 单据主表 where 单据编号 = 'S1' and 单据类型 = '3'"))
+                        s.SetValue("Main", "APP009DateTimePicker210", #2026-03-02#)
+                        s.SetValue("Main", "APP009TextBox210", "S1")
+                        s.SetValue("Main", "APP009ComboBox210", "张三")
+                        s.SetValue("Main", "APP009ComboBox211", "工地A")
+                        s.SetValue("Main", "APP009ComboBox212", "一厂")
+                        s.Click("Main", "APP009Cb9")
+                        Assert.Equal("销售单编号重复,请仔细核对!", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J23SalesSlipPostLowersStockWritesReceivableRefusesDelete()
+        Session.Run(Sub(s)
+                        s.Login()
+                        s.Form("Main").OpenPage("APP007")
+                        Customer(s, "工地A", "张三", 1000)
+                        Slip(s)
+                        s.Click("Main", "APP009Cb10")
+                        Assert.Equal("记账完毕!", s.Messages.Last())
+                        Assert.Equal(8.0, s.Scalar("select 当前库存 from 产品表"))
+                        Dim r = s.Query("select 期初, 贷方, 结余, 一级结余 from 应收应付 where 科目 = '销售应收'").Rows(0)
+                        Assert.Equal({1000.0, 100.0, 1100.0, 1100.0}, r.ItemArray.Select(Function(v) CDbl(v)))
+                        s.Click("Main", "APP009Cb6")
+                        s.Click("Main", "APP009Cb11")
+                        Assert.Equal("单据已记账,无法删除!", s.Messages.Last())
+                        s.Click("Main", "APP009Cb4")
+                        Assert.Contains("销售单据.xls", s.Output.ToString())
+                        s.Click("Main", "APP009Cb5")
+                        Assert.Contains("S1", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J13J15PickListsAndProductDropDown()
+        Session.Run(Sub(s)
+                        s.Login()
+                        s.Form("Main").OpenPage("APP007")
+                        Customer(s, "工地A", "张三", 1000)
+                        Slip(s)
+                        Dim grid = CType(s.Control("Main", "APP009Table2"), Foxtable.WinForm.Table)
+                        grid.Table.Source.Position = 0
+                        grid.GetType().GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(grid.Columns("品名").Index, 0)})
+                        Assert.Equal("水泥", CType(s.Control("Jcsj13", "Table1"), Foxtable.WinForm.Table).Table.Rows(0)("产品名称"))
+                        s.Form("Cx_xs").Show()
+                        For Each c In {"ComboBox2", "ComboBox3", "ComboBox4"}
+                            CType(s.Control("Cx_xs", c), Control).Focus()
+                            Application.DoEvents()
+                        Next
+                        s.SetValue("Cx_xs", "ComboBox4", "水泥")
+                        CType(s.Control("Cx_xs", "ComboBox5"), Control).Focus()
+                        Application.DoEvents()
+                        Assert.Equal({"", "张三", "工地A", "水泥", "P42"}, Enumerable.Range(1, 5).Select(Function(i) CStr(s.Control("Cx_xs", "ComboBox" & i).ComboList)))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J23CxXsdListsSlipsWithTotal()
+        Session.Run(Sub(s)
+                        s.Login()
+                        Slip(s)
+                        s.Click("Main", "APP009Cb6")
+                        s.Click("Main", "APP009Cb1")
+                        s.SetValue("Cx_xsd", "ComboBox2", "张三")
+                        CType(s.Control("Cx_xsd", "RadioButton2"), RadioButton).Checked = True
+                        s.Click("Cx_xsd", "Button1")
+                        Dim t = Grid(s, "APP009Table1")
+                        Assert.Equal(1, t.Rows.Count)
+                        Assert.Contains("总计", t.Grid.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).Select(Function(c) CStr(c.FormattedValue)))
+                        s.Click("Cx_xsd", "Button2")
+                        Assert.Null(s.Control("Cx_xsd", "ComboBox2").Value)
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J24ReceiptsWithAndWithoutSite()
+        Session.Run(Sub(s)
+                        s.Login()
+                        s.Query("insert into 账户表 (账户名称,初始余额,当前余额) values ('现金',0,0)")
+                        s.Query("insert into 资金表 (账户,结余) values ('现金',200)")
+                        s.Form("Main").OpenPage("APP007")
+                        Customer(s, "工地A", "张三", 1000)
+                        s.Form("Main").OpenPage("APP024")
+                        s.Click("Main", "APP024Cb2")
+                        s.Click("Main", "APP024Cb6")
+                        Assert.Equal("请填写收款日期!", s.Messages.Last())
+                        Receipt(s, "张三", "工地A", 300)
+                        Receipt(s, "张三", Nothing, 100)
+                        Assert.Equal(400.0, s.Scalar("select 当前余额 from 账户表"))
+                        Dim rows = s.Query("select 二级单位, 期初, 借方, 结余, 一级期初, 一级结余 from 应收应付 where 科目 = '销售收款' order by _Identify").Rows
+                        Assert.Equal({"工地A", "1000", "300", "700", "1000", "700"}, rows(0).ItemArray.Select(Function(v) CStr(v)))
+                        Assert.Equal({"业务员回款", "", "100", "", "700", "600"}, rows(1).ItemArray.Select(Function(v) CStr(v)))
+                        Assert.Equal({500.0, 600.0}, s.Query("select 结余 from 资金表 where 科目 = '销售回款'").Rows.Cast(Of System.Data.DataRow).Select(Function(r) CDbl(r(0))))
+                        s.SetValue("Main", "APP024Combobox110", "现金")
+                        s.Click("Main", "APP024Cb1")
+                        s.Click("Main", "APP024Cb5")
+                        Dim t = Grid(s, "APP024Table1")
+                        Assert.Contains("400", t.Grid.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).Select(Function(c) CStr(c.FormattedValue)))
+                        s.Click("Main", "APP024Cb3")
+                        Assert.Contains(".xls", s.Output.ToString())
+                        s.Click("Main", "APP024Cb4")
+                        Assert.Contains("300", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J25ReceivablesPerSalespersonAndLines()
+        Session.Run(Sub(s)
+                        s.Login()
+                        s.Form("Main").OpenPage("APP007")
+                        Customer(s, "工地A", "张三", 1000)
+                        Customer(s, "工地B", "李四", 300)
+                        s.Form("Main").OpenPage("APP025")
+                        s.Click("Main", "APP025Cb1")
+                        s.Click("Cx_ys", "Button1")
+                        Dim t = Grid(s, "APP025Table1")
+                        Assert.Equal(1300.0, CDbl(t.Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "总计").Cells("应收总额").Value))
+                        s.SetValue("Cx_ys", "ComboBox2", "张三")
+                        s.Click("Cx_ys", "Button2")
+                        Assert.Equal("工地A", t.Rows.Single()("工地名称"))
+                        s.Click("Main", "APP025Cb2")
+                        Assert.Contains("应收账款.xls", s.Output.ToString())
+                        s.Click("Main", "APP025Cb3")
+                        Assert.Contains("工地A", s.Messages.Last())
+                        s.Click("Cx_ys", "Button3")
+                        Assert.Null(s.Control("Cx_ys", "ComboBox2").Value)
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J26SalesLedgerLinesAndGrouped()
+        Session.Run(Sub(s)
+                        s.Login()
+                        Slip(s)
+                        s.Form("Main").OpenPage("APP026")
+                        s.Click("Main", "APP026Cb2")
+                        s.SetValue("Cx_xs", "ComboBox1", "一厂")
+                        s.Click("Cx_xs", "Button1")
+                        Dim t = Grid(s, "APP026Table1")
+                        Assert.Equal("工地A", t.Rows.Single()("工地名称"))
+                        s.Click("Cx_xs", "Button2")
+                        Assert.Equal(2.0, CDbl(t.Rows(0)("数量")))
+                        s.Click("Main", "APP026Cb1")
+                        Assert.Contains("销售明细账.xls", s.Output.ToString())
+                        s.Click("Main", "APP026Cb3")
+                        Assert.Contains("水泥", s.Messages.Last())
+                        s.Click("Cx_xs", "Button3")
+                        Assert.Null(s.Control("Cx_xs", "ComboBox1").Value)
+                    End Sub)
+    End Sub
+End Class
