@@ -6,6 +6,11 @@ Public Class SalesTests
         Return CType(s.Control("Main", name), Foxtable.WinForm.Table).Table
     End Function
 
+    ''' <summary>The rows a grid shows, total rows included.</summary>
+    Private Shared Function Shown(s As Session, name As String) As List(Of System.Data.DataRowView)
+        Return Grid(s, name).Source.List.Cast(Of System.Data.DataRowView).ToList()
+    End Function
+
     Private Shared Sub Customer(s As Session, name As String, ywy As String, amount As Double)
         s.Click("Main", "APP007Cb2")
         s.SetValue("Main", "APP007TextBox1", name)
@@ -163,7 +168,7 @@ Public Class SalesTests
                         s.Click("Cx_xsd", "Button1")
                         Dim t = Grid(s, "APP009Table1")
                         Assert.Equal(1, t.Rows.Count)
-                        Assert.Contains("总计", t.Grid.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).Select(Function(c) CStr(c.FormattedValue)))
+                        Assert.Equal("总计", Shown(s, "APP009Table1")(0)("单据编号"))
                         s.Click("Cx_xsd", "Button2")
                         Assert.Null(s.Control("Cx_xsd", "ComboBox2").Value)
                     End Sub)
@@ -185,14 +190,13 @@ Public Class SalesTests
                         Receipt(s, "张三", Nothing, 100)
                         Assert.Equal(400.0, s.Scalar("select 当前余额 from 账户表"))
                         Dim rows = s.Query("select 二级单位, 期初, 借方, 结余, 一级期初, 一级结余 from 应收应付 where 科目 = '销售收款' order by _Identify").Rows
-                        Assert.Equal({"工地A", "1000", "300", "700", "1000", "700"}, rows(0).ItemArray.Select(Function(v) CStr(v)))
-                        Assert.Equal({"业务员回款", "", "100", "", "700", "600"}, rows(1).ItemArray.Select(Function(v) CStr(v)))
+                        Assert.Equal({"工地A", "1000", "300", "700", "1000", "700"}, rows(0).ItemArray.Select(Function(v) v.ToString()))
+                        Assert.Equal({"业务员回款", "", "100", "", "700", "600"}, rows(1).ItemArray.Select(Function(v) v.ToString()))
                         Assert.Equal({500.0, 600.0}, s.Query("select 结余 from 资金表 where 科目 = '销售回款'").Rows.Cast(Of System.Data.DataRow).Select(Function(r) CDbl(r(0))))
                         s.SetValue("Main", "APP024Combobox110", "现金")
                         s.Click("Main", "APP024Cb1")
                         s.Click("Main", "APP024Cb5")
-                        Dim t = Grid(s, "APP024Table1")
-                        Assert.Contains("400", t.Grid.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).Select(Function(c) CStr(c.FormattedValue)))
+                        Assert.Equal(400.0, Shown(s, "APP024Table1")(0)("金额"))
                         s.Click("Main", "APP024Cb3")
                         Assert.Contains(".xls", s.Output.ToString())
                         s.Click("Main", "APP024Cb4")
@@ -211,7 +215,7 @@ Public Class SalesTests
                         s.Click("Main", "APP025Cb1")
                         s.Click("Cx_ys", "Button1")
                         Dim t = Grid(s, "APP025Table1")
-                        Assert.Equal(1300.0, CDbl(t.Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "总计").Cells("应收总额").Value))
+                        Assert.Equal({"总计", "1300"}, Shown(s, "APP025Table1")(0).Row.ItemArray.Select(Function(v) v.ToString()))
                         s.SetValue("Cx_ys", "ComboBox2", "张三")
                         s.Click("Cx_ys", "Button2")
                         Assert.Equal("工地A", t.Rows.Single()("工地名称"))

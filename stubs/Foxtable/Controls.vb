@@ -123,9 +123,10 @@ Namespace Foxtable.WinForm
                 If v Is Nothing Then
                     Checked = False
                 Else
-                    MyBase.Value = CDate(v)
                     Checked = True
+                    MyBase.Value = CDate(v)
                 End If
+                OnValueChanged(EventArgs.Empty)
             End Set
         End Property
     End Class
