@@ -98,6 +98,10 @@ Namespace Foxtable
 
         Public Function AddNew() As Row
             Dim r As DataRow = DataTable.AddNew()
+            ' A new row takes the values that the load filter fixes (列 = '值').
+            For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(If(DataTable.LoadFilter, ""), "(?:^|\s[Aa]nd\s)\s*\[?(\w+)\]?\s*=\s*'([^']*)'\s*(?=$|\s[Aa]nd\s)")
+                r(m.Groups(1).Value) = m.Groups(2).Value
+            Next
             Rebind()
             Dim i As Integer = View.Cast(Of DataRowView).ToList().FindIndex(Function(v) v.Row Is r.Base)
             If i >= 0 Then Source.Position = i
