@@ -43,6 +43,7 @@ Public Class SalesTests
         Dim line As Row = Grid(s, "APP009Table2").Current
         line("品名") = "水泥" : line("规格") = "P42" : line("数量") = 2 : line("单价") = 50 : line("金额") = 100
         s.Click("Main", "APP009Cb9")
+        s.Click("Main", "APP009Cb6")
         Grid(s, "APP009Table1").Source.Position = 0
         s.Click("Main", "APP009Cb3")
     End Sub
@@ -161,7 +162,6 @@ Public Class SalesTests
         Session.Run(Sub(s)
                         s.Login()
                         Slip(s)
-                        s.Click("Main", "APP009Cb6")
                         s.Click("Main", "APP009Cb1")
                         s.SetValue("Cx_xsd", "ComboBox2", "张三")
                         CType(s.Control("Cx_xsd", "RadioButton2"), RadioButton).Checked = True
