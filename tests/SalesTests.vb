@@ -140,10 +140,12 @@ Public Class SalesTests
                         s.Login()
                         s.Form("Main").OpenPage("APP007")
                         Customer(s, "工地A", "张三", 1000)
+                        s.Click("Main", "APP007Cb5")
+                        s.SetValue("Jcsj11", "TextBox1", "张三")
+                        s.Click("Jcsj11", "Button1")
                         Slip(s)
-                        Dim grid = CType(s.Control("Main", "APP009Table2"), Foxtable.WinForm.Table)
-                        grid.Table.Source.Position = 0
-                        grid.GetType().GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(grid.Columns("品名").Index, 0)})
+                        Grid(s, "APP009Table2").Source.Position = 0
+                        s.Form("Jcsj13").OpenDropDown(New Foxtable.WinForm.CellDropDown(Grid(s, "APP009Table2"), "品名"))
                         Assert.Equal("水泥", CType(s.Control("Jcsj13", "Table1"), Foxtable.WinForm.Table).Table.Rows(0)("产品名称"))
                         s.Form("Cx_xs").Show()
                         For Each c In {"ComboBox2", "ComboBox3", "ComboBox4"}
@@ -162,6 +164,7 @@ Public Class SalesTests
         Session.Run(Sub(s)
                         s.Login()
                         Slip(s)
+                        s.Click("Main", "APP009Cb6")
                         s.Click("Main", "APP009Cb1")
                         s.SetValue("Cx_xsd", "ComboBox2", "张三")
                         CType(s.Control("Cx_xsd", "RadioButton2"), RadioButton).Checked = True
@@ -239,12 +242,12 @@ Public Class SalesTests
                         s.Click("Cx_xs", "Button1")
                         Dim t = Grid(s, "APP026Table1")
                         Assert.Equal("工地A", t.Rows.Single()("工地名称"))
-                        s.Click("Cx_xs", "Button2")
-                        Assert.Equal(2.0, CDbl(t.Rows(0)("数量")))
                         s.Click("Main", "APP026Cb1")
                         Assert.Contains("销售明细账.xls", s.Output.ToString())
                         s.Click("Main", "APP026Cb3")
                         Assert.Contains("水泥", s.Messages.Last())
+                        s.Click("Cx_xs", "Button2")
+                        Assert.Equal(2.0, CDbl(t.Rows(0)("数量")))
                         s.Click("Cx_xs", "Button3")
                         Assert.Null(s.Control("Cx_xs", "ComboBox1").Value)
                     End Sub)

@@ -250,10 +250,10 @@ Partial Public Module UserCode
                 End If
                 tb0.Cells(i + 1, 1).Text = .Rows(i).Item("日期")
                 tb0.Cells(i + 1, 2).Text = .Rows(i).Item("科目")
-                tb0.Cells(i + 1, 3).Text = .Rows(i).Item("期初应收")
+                tb0.Cells(i + 1, 3).Text = .Rows(i).Item("期初")
                 tb0.Cells(i + 1, 4).Text = .Rows(i).Item("增加应收")
-                tb0.Cells(i + 1, 5).Text = .Rows(i).Item("减少应收")
-                tb0.Cells(i + 1, 6).Text = .Rows(i).Item("结余应收")
+                tb0.Cells(i + 1, 5).Text = .Rows(i).Item("收回应收")
+                tb0.Cells(i + 1, 6).Text = .Rows(i).Item("结余")
             Next
         End With
         If tb.Cols.Contains("工地名称") Then

@@ -57,10 +57,13 @@ Namespace Foxtable
 
         ''' <summary>Shows the DataTable's current rows (dropping a subtotal view).</summary>
         Friend Sub Rebind()
-            If View Is Nothing OrElse View.Table IsNot DataTable.Base Then
+            Dim fresh As Boolean = View Is Nothing OrElse View.Table IsNot DataTable.Base
+            If fresh Then
                 View = New DataView(DataTable.Base, If(View Is Nothing, "", View.RowFilter), If(View Is Nothing, "", View.Sort), DataViewRowState.CurrentRows)
             End If
             Source.DataSource = View
+            ' A new table (Fill, DataSource) brings new columns: the grid builds them again.
+            If fresh AndAlso Grid IsNot Nothing Then Grid.DataSource = Nothing : Grid.DataSource = Source
         End Sub
 
         Public Property Filter As String
