@@ -53,6 +53,7 @@ Public Class SalesTests
         Session.Run(Sub(s)
                         s.Login()
                         s.Form("Main").OpenPage("APP007")
+                        Assert.Equal("全部客户", CType(s.Control("Main", "APP007TreeView1"), TreeView).Nodes(0).Text)
                         s.Click("Main", "APP007Cb5")
                         s.SetValue("Jcsj11", "TextBox1", "张三")
                         s.Click("Jcsj11", "Button1")
@@ -138,24 +139,29 @@ Public Class SalesTests
     Public Sub J13J15PickListsAndProductDropDown()
         Session.Run(Sub(s)
                         s.Login()
+                        For Each f In {"Jcsj2", "Jcsj11"}
+                            s.Form(f).Show()
+                            s.SetValue(f, "TextBox1", If(f = "Jcsj2", "一厂", "张三"))
+                            s.Click(f, "Button1")
+                        Next
                         s.Form("Main").OpenPage("APP007")
                         Customer(s, "工地A", "张三", 1000)
-                        s.Click("Main", "APP007Cb5")
-                        s.SetValue("Jcsj11", "TextBox1", "张三")
-                        s.Click("Jcsj11", "Button1")
                         Slip(s)
                         Grid(s, "APP009Table2").Source.Position = 0
                         s.Form("Jcsj13").OpenDropDown(New Foxtable.WinForm.CellDropDown(Grid(s, "APP009Table2"), "品名"))
                         Assert.Equal("水泥", CType(s.Control("Jcsj13", "Table1"), Foxtable.WinForm.Table).Table.Rows(0)("产品名称"))
-                        s.Form("Cx_xs").Show()
-                        For Each c In {"ComboBox2", "ComboBox3", "ComboBox4"}
-                            CType(s.Control("Cx_xs", c), Control).Focus()
-                            Application.DoEvents()
+                        Dim lists As New List(Of String)
+                        For Each f In {"Cx_xsd", "Cx_ys", "Cx_xs"}
+                            s.Form(f).Show()
+                            If f = "Cx_xs" Then s.SetValue(f, "ComboBox4", "水泥")
+                            For i = 1 To 5
+                                If Not s.Form(f).Controls.Contains("ComboBox" & i) Then Continue For
+                                CType(s.Control(f, "ComboBox" & i), Control).Focus()
+                                Application.DoEvents()
+                                lists.Add(s.Control(f, "ComboBox" & i).ComboList)
+                            Next
                         Next
-                        s.SetValue("Cx_xs", "ComboBox4", "水泥")
-                        CType(s.Control("Cx_xs", "ComboBox5"), Control).Focus()
-                        Application.DoEvents()
-                        Assert.Equal({"", "张三", "工地A", "水泥", "P42"}, Enumerable.Range(1, 5).Select(Function(i) CStr(s.Control("Cx_xs", "ComboBox" & i).ComboList)))
+                        Assert.Equal({"一厂", "张三", "工地A", "张三", "工地A", "一厂", "张三", "工地A", "水泥", "P42"}, lists)
                     End Sub)
     End Sub
 
