@@ -135,6 +135,23 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub UnpostedOrderIsDeletedWithItsLines()
+        Session.Run(Sub(s)
+            s.Login()
+            Order(s)
+            s.Click("Main", "APP005Cb9")
+            s.Click("Main", "APP005Cb6")
+            s.Click("Main", "APP005Cb1")
+            s.Click("Main", "APP005Cb3")
+            s.Click("Main", "APP005Cb6")
+            s.Reply = DialogResult.Yes
+            s.Click("Main", "APP005Cb11")
+            Assert.Equal("您确定要删除这条单据吗?", s.Messages.Last())
+            Assert.Equal(0L, s.Scalar("select (select count(*) from 单据主表 where 单据编号 = 'CG1') + (select count(*) from 单据子表)"))
+                End Sub)
+    End Sub
+
+    <Fact>
     Public Sub OrderSaveRefusesEachMissingOrWrongEntry()
         Session.Run(Sub(s)
             s.Login()

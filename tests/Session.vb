@@ -11,6 +11,8 @@ Public Class Session
     Public ReadOnly Folder As String
     Public ReadOnly Messages As New List(Of String)
     Public ReadOnly Output As New StringWriter
+    ''' <summary>The button that answers a yes/no message box; otherwise it is closed.</summary>
+    Public Reply As DialogResult = DialogResult.None
 
     Private Sub New()
         Folder = Path.Combine(Path.GetTempPath(), "fxtest_" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
@@ -59,7 +61,8 @@ Public Class Session
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.GetType().Name.Contains("MessageBox") Then
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                f.Close()
+                Dim answer As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text = Reply.ToString())
+                If answer Is Nothing Then f.Close() Else answer.PerformClick()
             ElseIf f.Text = "打印预览" Then
                 Messages.Add(f.Controls("Preview").Text)
                 f.Close()

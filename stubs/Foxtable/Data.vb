@@ -280,19 +280,16 @@ Namespace Foxtable
         End Property
     End Class
 
-    ''' <summary>The loaded rows of a DataTable; Clear drops them without deleting them from the database.</summary>
+    ''' <summary>The loaded rows of a DataTable; Clear deletes them all (Save writes the deletes).</summary>
     Public Class DataRowList
         Inherits List(Of DataRow)
-        Private ReadOnly Owner As DataTable
 
         Public Sub New(ByVal owner As DataTable)
             MyBase.New(owner.Base.Rows.Cast(Of System.Data.DataRow).Where(Function(r) r.RowState <> System.Data.DataRowState.Deleted).Select(Function(r) New DataRow(owner, r)))
-            Me.Owner = owner
         End Sub
 
-        Public Shadows Sub Clear(Optional ByVal keep As Boolean = False)
-            Owner.Base.Rows.Clear()
-            Owner.Base.AcceptChanges()
+        Public Shadows Sub Clear(Optional ByVal all As Boolean = False)
+            ForEach(Sub(r) r.Delete())
         End Sub
     End Class
 
