@@ -58,7 +58,7 @@ Partial Public Module UserCode
 			Forms("Main").Controls(Vars.Var("Pcode") & "flag").Value = "Y"
 		End Function
 
-		' Main's AfterLoad: the customer tree as Jcsj11 builds it.
+		' Runs when Main loads: the customer tree as Jcsj11 builds it.
 		Public Function AAPP007TREE(ByVal ParamArray Args() As Object)
 			Dim S1 As System.Windows.Forms.TreeView = Forms("Main").Controls("APP007TreeView1").basecontrol
 			S1.Nodes.Clear()
@@ -68,7 +68,7 @@ Partial Public Module UserCode
 			Next
 		End Function
 
-		' APP007TreeView1's AfterSelectNode: a 业务员 node filters the customers, the root shows all.
+		' Runs when a node of APP007TreeView1 is chosen: a 业务员 node filters the customers, the root shows all.
 		Public Function AAPP007TREEVIEW1(ByVal ParamArray Args() As Object)
 			Dim nd As System.Windows.Forms.TreeNode = Forms("Main").Controls("APP007TreeView1").basecontrol.SelectedNode
 			Dim tb As Table = Forms("Main").Controls("APP007Table1").Table
