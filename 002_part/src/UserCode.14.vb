@@ -145,6 +145,19 @@ Partial Public Module UserCode
 		Grid.DataTable.Load(True)
 	End Function
 
+	Function AAPP028CB2(ByVal Args() As Object)
+		Vars.Var("Pcode") = "APP028"
+		Vars.Var("Pgrid") = "车辆档案"
+		Dim Pf As Foxtable.WinForm.Form = Forms("Main")
+		Dim SplitContainer1 As Foxtable.WinForm.SplitContainer = Pf.Controls(Vars.Var("Pcode") & "SplitContainer1")
+		Dim x As Integer
+		For x = 1 To 5
+			Pf.Controls(Vars.Var("Pcode") & "Cb" & x).Enabled = False
+		Next
+		Pf.Controls(Vars.Var("Pcode") & "flag").Value = "N"
+		SplitContainer1.Panel1.Collapsed = False
+	End Function
+
 	Function AAPP028CB3(ByVal Args() As Object)
 		Vars.Var("Pcode") = "APP028"
 		Vars.Var("Pgrid") = "车辆档案"

@@ -9,6 +9,24 @@ Imports System.Text.RegularExpressions
 Partial Public Module UserCode
 
 #Region "运费管理"
+    Public Function AAPP029CB1(ByVal Args() As Object)
+        Var("Pcode") = "APP029"
+        Var("Pgrid") = "运费管理"
+        With Forms("Main")
+            Dim sp As WinForm.SplitContainer = .Controls(Var("Pcode") & "SplitContainer1")
+            ' A charge: 分厂 in ComboBox1, 车牌号 in ComboBox2; APP029Cb2 opens a payment (flag Y).
+            For i As Integer = 1 To 4
+                .Controls(Var("Pcode") & "Cb" & i).Enabled = False
+            Next
+            .Controls(Var("Pcode") & "flag").Value = If(Args IsNot Nothing AndAlso Args.Length > 0, Args(0), "N")
+            sp.Panel1.Collapsed = False
+        End With
+    End Function
+
+    Public Function AAPP029CB2(ByVal Args() As Object)
+        Functions.Execute("APP029Cb1", "Y")
+    End Function
+
     Public Function AAPP029CB3(ByVal Args() As Object)
         Var("Pcode") = "APP029"
         Var("Pgrid") = "运费管理"

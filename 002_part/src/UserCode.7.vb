@@ -15,6 +15,21 @@ Partial Public Module UserCode
 #Region "客户端自定义代码"
 
 
+    Function AAPP010CB1(ByVal Args() As Object)
+        Vars("Pcode") = "APP010"
+        Vars("Pgrid") = "账户管理"
+        Dim Form As Foxtable.WinForm.Form
+        Dim T As Integer
+        Dim SplitContainer1 As Foxtable.WinForm.SplitContainer
+        Form = Forms("Main")
+        SplitContainer1 = Form.Controls(Vars("Pcode") & "SplitContainer1")
+        For T = 1 To 4
+            Form.Controls(Vars("Pcode") & "Cb" & T).Enabled = False
+        Next
+        Form.Controls(Vars("Pcode") & "flag").Value = "N"
+        SplitContainer1.Panel1.Collapsed = False
+    End Function
+
     ''' <summary>
     ''' Saves a new account and writes its opening entry to the funds ledger; Controlnamelist and
     ''' Namelist must stay in the same order, because a blank control is reported by the name at the

@@ -35,6 +35,64 @@ Partial Public Module UserCode
         Form.Controls(Vars("Pcode") & "Table1").Table.DataTable.RejectChanges() '放弃数据修改
         Return Nothing
     End Function
+    Public Function AAPP011CB2(ByVal Args() As Object) As Object
+        Vars("Pcode") = "APP011"
+        Vars("Pgrid") = "收支登记"
+
+        Dim Form As Foxtable.WinForm.Form = Forms("Main")
+        Dim MainSplitContainer As Foxtable.WinForm.SplitContainer = Form.Controls(Vars("Pcode") & "SplitContainer1")
+        For i As Integer = 1 To 5
+            Form.Controls(Vars("Pcode") & "Cb" & i).Enabled = False
+        Next
+        Form.Controls(Vars("Pcode") & "Cb8").Enabled = False
+        Form.Controls(Vars("Pcode") & "flag").Value = "N"
+        MainSplitContainer.Panel1.Collapsed = False '打开隐藏区域
+        Return Nothing
+    End Function
+    Public Function AAPP011CB6(ByVal Args() As Object) As Object
+        Vars("Pcode") = "APP011"
+        Vars("Pgrid") = "收支登记"
+
+        Dim Form As Foxtable.WinForm.Form = Forms("Main")
+        Dim P As String = Vars("Pcode")
+        Dim Names() As String = "DateTimePicker1,ComboBox1,NumericComboBox1".Split(","), Texts() As String = "日期,账户,金额".Split(",")
+        For i As Integer = 0 To Names.Length - 1
+            If Form.Controls(P & Names(i)).Value = Nothing Then
+                MessageBox.Show("请填写" & Texts(i) & "!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Form.Controls(P & Names(i)).Select()
+                Return Nothing
+            End If
+        Next
+        ' A 收入类型 makes an income (单据类别 '4'); else the 费用类型 makes an expense ('5', counted by APP015).
+        Dim Income As Boolean = Form.Controls(P & "DropDownBox1").Value IsNot Nothing
+        Dim Subject As Object = Form.Controls(P & If(Income, "DropDownBox1", "DropDownBox2")).Value
+        If Subject Is Nothing Then
+            MessageBox.Show("请填写收入类型或费用类型!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Return Nothing
+        End If
+        Dim Account As String = Form.Controls(P & "ComboBox1").Value
+        Dim Amount As Double = Form.Controls(P & "NumericComboBox1").Value
+        Dim Change As Double = If(Income, Amount, -Amount)
+        Dim Cmd As New Foxtable.SQLCommand
+        Cmd.ConnectionName = "erp"
+        ' The account's last 结余 is the new row's 期初, as in APP006Cb6.
+        Cmd.CommandText = "select top 1 [结余] from {资金表} where 账户 = ? order by [_Identify] desc"
+        Cmd.Parameters.Add("@账户", Account)
+        Dim Balance As Double = Cmd.ExecuteScalar
+        Cmd.CommandText = "Insert Into {资金表} ([日期],[科目],[账户],[往来单位],[分厂],[期初],[收入],[支出],[结余],[单据类别],[备注]) values(?,?,?,?,?,?,?,?,?,?,?)"
+        Cmd.Parameters.Clear()
+        For Each v As Object In New Object() {Form.Controls(P & "DateTimePicker1").Value, Subject, Account, Form.Controls(P & "TextBox1").Value, Form.Controls(P & "DropDownBox3").Value, Balance, If(Income, Amount, 0), If(Income, 0, Amount), Balance + Change, If(Income, "4", "5"), Form.Controls(P & "TextBox2").Value}
+            Cmd.Parameters.Add("?", v)
+        Next
+        Cmd.ExecuteNonQuery()
+        Cmd.CommandText = "update {账户表} set 当前余额 = 当前余额 + ? where 账户名称 = ?"
+        Cmd.Parameters.Clear()
+        Cmd.Parameters.Add("@变动", Change)
+        Cmd.Parameters.Add("@账户", Account)
+        Cmd.ExecuteNonQuery()
+        Functions.Execute("APP011Cb7")
+        Return Nothing
+    End Function
     Public Function AAPP011CB8(ByVal Args() As Object) As Object
         Vars("Pcode") = "APP011"
         Vars("Pgrid") = "收支登记"

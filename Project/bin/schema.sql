@@ -132,7 +132,8 @@ CREATE TABLE IF NOT EXISTS [账户表] (
 );
 
 -- Cash ledger with a running balance per 账户 (APP011). 单据类别: '0' opening entry, '2'
--- payment, '3' receipt, '5' expense (summed per 分厂 by APP015), '9' freight payment.
+-- payment, '3' receipt, '4' income and '5' expense entered on APP011 (the expenses summed per
+-- 分厂 by APP015), '9' freight payment.
 CREATE TABLE IF NOT EXISTS [资金表] (
     [_Identify] INTEGER PRIMARY KEY AUTOINCREMENT,
     [日期] DATETIME,

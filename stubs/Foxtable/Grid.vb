@@ -52,7 +52,6 @@ Namespace Foxtable
             Me.Name = name : Me.Grid = grid : DataTable = data
             data.Views.Add(Me)
             Rebind()
-            Grid.DataSource = Source
         End Sub
 
         ''' <summary>Shows the DataTable's current rows (dropping a subtotal view).</summary>
@@ -60,7 +59,14 @@ Namespace Foxtable
             If View Is Nothing OrElse View.Table IsNot DataTable.Base Then
                 View = New DataView(DataTable.Base, If(View Is Nothing, "", View.RowFilter), If(View Is Nothing, "", View.Sort), DataViewRowState.CurrentRows)
             End If
-            Source.DataSource = View
+            Show(View)
+        End Sub
+
+        ''' <summary>Puts a list in the grid, binding the grid again so that new columns show.</summary>
+        Private Sub Show(ByVal list As DataView)
+            If Source.DataSource Is list AndAlso Grid.ColumnCount = list.Table.Columns.Count Then Return
+            If Source.DataSource IsNot list Then Source.DataSource = list
+            Grid.DataSource = Nothing : Grid.DataSource = Source
         End Sub
 
         Public Property Filter As String
@@ -161,7 +167,7 @@ Namespace Foxtable
                 Next
                 shown = result
             Next
-            Source.DataSource = New DataView(shown)
+            Show(New DataView(shown))
         End Sub
 
         ''' <summary>Writes the shown rows to an .xls workbook.</summary>

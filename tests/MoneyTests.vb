@@ -1,0 +1,293 @@
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>J13 (Cx_yf), J14, J30–J34: accounts, cash ledger, profit, vehicles, freight.</summary>
+Public Class MoneyTests
+    Private Shared Sub Raise(ByVal c As Object, ByVal method As String)
+        GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Sets Main's controls named prefix &amp; name, then clicks the button.</summary>
+    Private Shared Sub Enter(ByVal s As Session, ByVal prefix As String, ByVal button As String, ByVal ParamArray pairs() As Object)
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            s.SetValue("Main", prefix & CStr(pairs(i)), pairs(i + 1))
+        Next
+        s.Click("Main", prefix & button)
+    End Sub
+
+    ''' <summary>Adds an item through a list editor: Jcsj2 分厂, Jcsj4 费用类型, Jcsj8 收入类型.</summary>
+    Private Shared Sub AddItem(ByVal s As Session, ByVal form As String, ByVal value As String)
+        s.Form(form).Show()
+        s.SetValue(form, "TextBox1", value)
+        s.Click(form, "Button1")
+    End Sub
+
+    Private Shared Sub AddAccount(ByVal s As Session, ByVal name As String, ByVal amount As Double)
+        s.Form("Main").OpenPage("APP010")
+        s.Click("Main", "APP010Cb1")
+        Enter(s, "APP010", "Cb6", "TextBox1", name, "NumericComboBox1", amount, "TextBox2", "账户")
+    End Sub
+
+    ''' <summary>Opens a drop-down box of APP011's panel and clicks an item of its list.</summary>
+    Private Shared Function Pick(ByVal s As Session, ByVal box As String, ByVal item As String) As Foxtable.WinForm.Form
+        Raise(s.Control("Main", box), "OnClick")
+        Dim f As Foxtable.WinForm.Form = s.Control("Main", box).DropForm
+        f.Controls("ListBox1").SelectedItem = item
+        Raise(f.Controls("ListBox1"), "OnClick")
+        Return f
+    End Function
+
+    Private Shared Function Grid(ByVal s As Session, ByVal name As String) As DataGridView
+        Return s.Control("Main", name)
+    End Function
+
+    Private Shared Function Cell(ByVal s As Session, ByVal name As String, ByVal row As Integer, ByVal col As String) As Object
+        Return Grid(s, name).Rows(row).Cells(col).Value
+    End Function
+
+    <Fact>
+    Public Sub J30_AccountSavedWithOpeningRow_ReloadExportPrint()
+        Session.Run(Sub(s)
+                        s.Login()
+                        s.Form("Main").OpenPage("APP010")
+                        s.Click("Main", "APP010Cb1")
+                        Assert.False(s.Control("Main", "APP010SplitContainer1").Panel1.Collapsed)
+                        Assert.False(s.Control("Main", "APP010Cb1").Enabled)
+                        Assert.Equal("N", s.Control("Main", "APP010flag").Value)
+                        s.Click("Main", "APP010Cb6")
+                        Assert.Equal({"请填写账户名称!"}, s.Messages)
+                        Enter(s, "APP010", "Cb6", "TextBox1", "现金", "NumericComboBox1", 1000, "TextBox2", "出纳")
+                        Assert.True(s.Control("Main", "APP010SplitContainer1").Panel1.Collapsed)
+                        Assert.True(s.Control("Main", "APP010Cb1").Enabled)
+                        Dim r As DataRow = s.Query("select * from 资金表").Rows(0)
+                        Assert.Equal({"期初建账", "现金", "1000", "1000", "0"}, {r("科目"), r("账户"), r("期初"), r("结余"), r("单据类别")}.Select(Function(v) CStr(v)))
+                        s.Query("insert into 账户表 (账户名称, 初始余额, 当前余额) values ('银行', 5, 5)")
+                        s.Click("Main", "APP010Cb2")
+                        Assert.Equal(2, Grid(s, "APP010Table1").Rows.Count)
+                        s.Click("Main", "APP010Cb3")
+                        Assert.Contains("open: " & s.Folder & "Reports\账户信息.xls", s.Output.ToString())
+                        s.Click("Main", "APP010Cb4")
+                        Assert.Contains("1	现金	1000	1000	出纳", s.Messages.Last())
+                        Assert.Contains("当前合计:  2个结算账户.", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J14_DropDownListsFillAndPutTheItemIntoTheBox()
+        Session.Run(Sub(s)
+                        s.Login()
+                        AddItem(s, "Jcsj8", "利息") : AddItem(s, "Jcsj4", "房租") : AddItem(s, "Jcsj4", "电费") : AddItem(s, "Jcsj2", "一厂")
+                        s.Form("Main").OpenPage("APP011")
+                        s.Click("Main", "APP011Cb2")
+                        Raise(s.Control("Main", "APP011DropDownBox2"), "OnClick")
+                        Dim f As Foxtable.WinForm.Form = s.Form("Fylx")
+                        Assert.True(f.Opened)
+                        Assert.Equal({"房租", "电费"}, CType(f.Controls("ListBox1"), ListBox).Items.Cast(Of Object))
+                        f.Controls("ListBox1").SelectedItem = "电费"
+                        Raise(f.Controls("ListBox1"), "OnClick")
+                        Assert.False(f.Opened)
+                        Pick(s, "APP011DropDownBox1", "利息")
+                        Pick(s, "APP011DropDownBox3", "一厂")
+                        Assert.Equal({"利息", "电费", "一厂"}, {1, 2, 3}.Select(Function(i) s.Control("Main", "APP011DropDownBox" & i).Value))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J31_CashLedgerEntryMovesBalance_QueryExportPrintReset()
+        Session.Run(Sub(s)
+                        s.Login()
+                        AddItem(s, "Jcsj8", "利息") : AddItem(s, "Jcsj4", "房租") : AddItem(s, "Jcsj2", "一厂")
+                        AddAccount(s, "现金", 1000)
+                        s.Form("Main").OpenPage("APP011")
+                        s.Click("Main", "APP011Cb1")
+                        Assert.Equal("账户为必选项!", s.Messages.Last())
+                        s.Click("Main", "APP011Cb2")
+                        Assert.False(s.Control("Main", "APP011Cb8").Enabled)
+                        Enter(s, "APP011", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "现金", "NumericComboBox1", 50)
+                        Assert.Equal("请填写收入类型或费用类型!", s.Messages.Last())
+                        Pick(s, "APP011DropDownBox1", "利息")
+                        Enter(s, "APP011", "Cb6", "NumericComboBox1", 200)
+                        s.Click("Main", "APP011Cb2")
+                        Pick(s, "APP011DropDownBox2", "房租") : Pick(s, "APP011DropDownBox3", "一厂")
+                        Enter(s, "APP011", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "现金", "NumericComboBox1", 50, "TextBox1", "房东")
+                        Assert.Equal(1150.0, s.Scalar("select 当前余额 from 账户表"))
+                        Dim t As DataTable = s.Query("select 科目, 分厂, 往来单位, 期初, 收入, 支出, 结余, 单据类别 from 资金表 where 单据类别 > '0' order by _Identify")
+                        Assert.Equal("利息|||1000|200|0|1200|4", String.Join("|", t.Rows(0).ItemArray))
+                        Assert.Equal("房租|一厂|房东|1200|0|50|1150|5", String.Join("|", t.Rows(1).ItemArray))
+                        Enter(s, "APP011", "Cb1", "Combobox110", "现金", "DateTimePicker110", Date.Today.AddDays(-1), "DateTimePicker111", Date.Today)
+                        Assert.Equal(3, Grid(s, "APP011Table1").Rows.Count)
+                        Assert.Equal(1150.0, Cell(s, "APP011Table1", 2, "结余"))
+                        s.Click("Main", "APP011Cb5")
+                        Assert.Contains("Reports\资金表.xls", s.Output.ToString())
+                        s.Click("Main", "APP011Cb8")
+                        Assert.Contains("账户名称: 现金", s.Messages.Last())
+                        Assert.Contains("房租	现金	房东	一厂	1200	0	50	1150	5", s.Messages.Last())
+                        Enter(s, "APP011", "Cb1", "DateTimePicker110", Date.Today.AddDays(1))
+                        Assert.Equal(0, Grid(s, "APP011Table1").Rows.Count)
+                        s.Click("Main", "APP011Cb2")
+                        s.SetValue("Main", "APP011TextBox2", "x")
+                        s.Click("Main", "APP011Cb7")
+                        Assert.Null(s.Control("Main", "APP011TextBox2").Value)
+                        Assert.True(s.Control("Main", "APP011Cb1").Enabled)
+                        Assert.True(s.Control("Main", "APP011SplitContainer1").Panel1.Collapsed)
+                    End Sub)
+    End Sub
+
+    ''' <summary>一厂: sales 1000, purchases 600, expense 30, freight 50; 二厂: purchases 200; 三厂: expense 10.</summary>
+    Private Shared Sub ProfitData(ByVal s As Session)
+        Dim d As String = "'" & Date.Today.ToString("yyyy-MM-dd") & " 00:00:00'"
+        s.Query("insert into 单据主表 (单据编号, 单据类型, 单据日期, 分厂) values ('S1','3'," & d & ",'一厂'),('P1','2'," & d & ",'一厂'),('P2','2'," & d & ",'二厂')")
+        s.Query("insert into 单据子表 (单据编号, 单据类型, 金额) values ('S1','3',600),('S1','3',400),('P1','2',600),('P2','2',200),('P1','3',999)")
+        s.Query("insert into 资金表 (日期, 分厂, 支出, 单据类别) values (" & d & ",'一厂',30,'5'),(" & d & ",'三厂',10,'5'),(" & d & ",'一厂',70,'2')")
+        s.Query("insert into 运费登记 (日期, 分厂, 增加应付, 减少应付, 类型) values (" & d & ",'一厂',50,0,'8'),(" & d & ",'一厂',0,40,'9')")
+    End Sub
+
+    <Fact>
+    Public Sub J32_ProfitPerBranchWithTotalRow_ExportPrint()
+        Session.Run(Sub(s)
+                        s.Login()
+                        ProfitData(s)
+                        s.Form("Main").OpenPage("APP015")
+                        Enter(s, "APP015", "Cb1", "DateTimePicker110", Date.Today)
+                        Dim g As DataGridView = Grid(s, "APP015Table1")
+                        Dim rows = g.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", {"分厂", "金额1", "金额2", "金额3", "金额4", "利润总额"}.Select(Function(c) r.Cells(c).Value))).ToList()
+                        Assert.Equal({"一厂|1000|600|30|50|320", "二厂||200|||-200", "三厂|||10||-10", "利润总计|1000|800|40|50|110"}, rows)
+                        s.Click("Main", "APP015Cb2")
+                        Assert.Contains("Reports\盈利分析.xls", s.Output.ToString())
+                        s.Click("Main", "APP015Cb3")
+                        Assert.Contains("一厂	1000	600	30	320", s.Messages.Last())
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J32_ProfitRules_BranchFilterHasNoTotalRow_NoFilterLeavesGrid_DatesBound()
+        Session.Run(Sub(s)
+                        s.Login()
+                        ProfitData(s)
+                        s.Form("Main").OpenPage("APP015")
+                        Enter(s, "APP015", "Cb1", "Combobox110", "二厂")
+                        Assert.Equal(1, Grid(s, "APP015Table1").Rows.Count)
+                        Assert.Equal(-200.0, Cell(s, "APP015Table1", 0, "利润总额"))
+                        Enter(s, "APP015", "Cb1", "Combobox110", Nothing)
+                        Assert.Equal(1, Grid(s, "APP015Table1").Rows.Count)
+                        Enter(s, "APP015", "Cb1", "DateTimePicker111", Date.Today.AddDays(-1))
+                        Assert.Equal({"利润总计"}, Grid(s, "APP015Table1").Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("分厂").Value))
+                    End Sub)
+    End Sub
+
+    Private Shared Sub AddVehicle(ByVal s As Session, ByVal owner As String, ByVal plate As String)
+        s.Form("Main").OpenPage("APP028")
+        s.Click("Main", "APP028Cb2")
+        Enter(s, "APP028", "Cb6", "TextBox1", owner, "TextBox2", plate, "TextBox3", "")
+    End Sub
+
+    <Fact>
+    Public Sub J33_VehicleAddFilterDeleteExportPrint()
+        Session.Run(Sub(s)
+                        s.Login()
+                        s.Form("Main").OpenPage("APP028")
+                        s.Click("Main", "APP028Cb2")
+                        Assert.False(s.Control("Main", "APP028Cb5").Enabled)
+                        Enter(s, "APP028", "Cb6", "TextBox1", "张三")
+                        Assert.Equal("请填写车牌号!", s.Messages.Last())
+                        Enter(s, "APP028", "Cb6", "TextBox2", "京A1", "TextBox3", "大车")
+                        AddVehicle(s, "李四", "沪B2")
+                        Assert.Equal(2L, s.Scalar("select count(*) from 车辆表"))
+                        Enter(s, "APP028", "Cb1", "TextBox110", "京")
+                        Assert.Equal(1, Grid(s, "APP028Table1").Rows.Count)
+                        s.Click("Main", "APP028Cb4")
+                        Assert.Contains("Reports\车辆档案.xls", s.Output.ToString())
+                        s.Click("Main", "APP028Cb5")
+                        Assert.Contains("1	张三	京A1	大车", s.Messages.Last())
+                        Assert.Contains("当前合计:  1条车辆信息.", s.Messages.Last())
+                        s.Click("Main", "APP028Cb3")
+                        Assert.Equal("李四", s.Scalar("select group_concat(车主) from 车辆表"))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J34_FreightChargeAndPayment_PayablePerOwner_CxYf()
+        Session.Run(Sub(s)
+                        s.Login()
+                        AddAccount(s, "现金", 1000)
+                        AddVehicle(s, "张三", "京A1")
+                        s.Form("Main").OpenPage("APP029")
+                        s.Click("Main", "APP029Cb1")
+                        Assert.Equal("N", s.Control("Main", "APP029flag").Value)
+                        Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "一厂", "ComboBox2", "京A1", "NumericComboBox1", 300)
+                        Assert.Equal({"总计", "张三"}, {0, 1}.Select(Function(i) Cell(s, "APP029Table1", i, "车主")))
+                        Assert.Equal(300.0, Cell(s, "APP029Table1", 0, "应付运费"))
+                        s.Click("Main", "APP029Cb2")
+                        Assert.Equal("Y", s.Control("Main", "APP029flag").Value)
+                        Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "现金", "ComboBox2", "张三", "NumericComboBox1", 100, "TextBox1", "付清一部分")
+                        Assert.Equal(200.0, Cell(s, "APP029Table1", 1, "应付运费"))
+                        Assert.Equal("0|300|300|8;300|100|200|9", String.Join(";", s.Query("select 期初, 增加应付 + 减少应付, 结余, 类型 from 运费登记 where 车主 = '张三'").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray))))
+                        Assert.Equal("支付运费|张三|1000|100|900|9", String.Join("|", s.Query("select 科目, 往来单位, 期初, 支出, 结余, 单据类别 from 资金表 where 单据类别 = '9'").Rows(0).ItemArray))
+                        Assert.Equal(900.0, s.Scalar("select 当前余额 from 账户表"))
+                        s.Click("Main", "APP029Cb3")
+                        Assert.Contains("Reports\运费明细.xls", s.Output.ToString())
+                        s.Click("Main", "APP029Cb4")
+                        s.SetValue("Cx_yf", "ComboBox2", "张三")
+                        s.Click("Cx_yf", "Button1")
+                        Assert.Equal(2, Grid(s, "APP029Table1").Rows.Count)
+                        Assert.Equal("一厂", Cell(s, "APP029Table1", 0, "分厂"))
+                        s.Click("Cx_yf", "Button2")
+                        Assert.Equal({"总计", "张三"}, {0, 1}.Select(Function(i) Cell(s, "APP029Table1", i, "车主")))
+                        s.Click("Cx_yf", "Button3")
+                        Assert.Null(s.Control("Cx_yf", "ComboBox2").Value)
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J34_FreightSaveRules_RunningBalancePerOwner_Refusals()
+        Session.Run(Sub(s)
+                        s.Login()
+                        AddAccount(s, "现金", 1000)
+                        AddVehicle(s, "张三", "京A1") : AddVehicle(s, "张三", "京A2") : AddVehicle(s, "李四", "沪B2")
+                        s.Form("Main").OpenPage("APP029")
+                        s.Click("Main", "APP029Cb1")
+                        Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "一厂", "NumericComboBox1", 300)
+                        Assert.Equal("请填写车牌号!", s.Messages.Last())
+                        Enter(s, "APP029", "Cb6", "ComboBox2", "京A1")
+                        For Each c In {"京A2:200", "沪B2:70"}
+                            s.Click("Main", "APP029Cb1")
+                            Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "二厂", "ComboBox2", c.Split(":"c)(0), "NumericComboBox1", CDbl(c.Split(":"c)(1)))
+                        Next
+                        s.Click("Main", "APP029Cb2")
+                        Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "现金", "ComboBox2", "张三")
+                        Assert.Equal("请填写付款金额!", s.Messages.Last())
+                        Enter(s, "APP029", "Cb6", "NumericComboBox1", 450)
+                        s.Click("Main", "APP029Cb2")
+                        Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "现金", "ComboBox2", "李四", "NumericComboBox1", 70)
+                        Assert.Equal("张三:300,张三:500,李四:70,张三:50,李四:0", s.Scalar("select group_concat(车主 || ':' || cast(结余 as int)) from 运费登记"))
+                        Assert.Equal("1000,550,480", s.Scalar("select group_concat(cast(结余 as int)) from 资金表"))
+                        Assert.Equal(480.0, s.Scalar("select 当前余额 from 账户表"))
+                        Assert.Equal({"总计:50", "张三:50", "李四:0"}, {0, 1, 2}.Select(Function(i) Cell(s, "APP029Table1", i, "车主") & ":" & Cell(s, "APP029Table1", i, "应付运费")))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J13_CxYfPickListsRefillOnEnter()
+        Session.Run(Sub(s)
+                        s.Login()
+                        AddItem(s, "Jcsj2", "一厂") : AddItem(s, "Jcsj2", "二厂")
+                        s.Query("insert into 车辆表 (车主, 车牌号) values ('张三','京A1'),('李四','沪B2'),('张三','京A2')")
+                        s.Query("insert into 运费登记 (车主, 车牌号) values ('张三','京A1'),('张三','京A2'),('李四','沪B2')")
+                        s.Form("Main").OpenPage("APP029")
+                        s.Click("Main", "APP029Cb4")
+                        Dim box = Function(n As String) s.Control("Cx_yf", n)
+                        Raise(box("ComboBox1"), "OnEnter")
+                        Assert.Equal("一厂|二厂", box("ComboBox1").ComboList)
+                        Raise(box("ComboBox3"), "OnEnter")
+                        Assert.Equal("", box("ComboBox3").ComboList)
+                        Raise(box("ComboBox2"), "OnEnter")
+                        Assert.Equal("张三|李四", box("ComboBox2").ComboList)
+                        s.SetValue("Cx_yf", "ComboBox2", "张三")
+                        Raise(box("ComboBox3"), "OnEnter")
+                        Assert.Equal("京A1|京A2", box("ComboBox3").ComboList)
+                        s.Query("insert into 车辆表 (车主, 车牌号) values ('王五','津C3')")
+                        Raise(box("ComboBox2"), "OnEnter")
+                        Assert.Equal("张三|李四|王五", box("ComboBox2").ComboList)
+                    End Sub)
+    End Sub
+End Class
