@@ -52,18 +52,21 @@ Namespace Foxtable
             Me.Name = name : Me.Grid = grid : DataTable = data
             data.Views.Add(Me)
             Rebind()
-            Grid.DataSource = Source
         End Sub
 
         ''' <summary>Shows the DataTable's current rows (dropping a subtotal view).</summary>
         Friend Sub Rebind()
-            Dim schema As Boolean = View IsNot Nothing AndAlso View.Table IsNot DataTable.Base
             If View Is Nothing OrElse View.Table IsNot DataTable.Base Then
                 View = New DataView(DataTable.Base, If(View Is Nothing, "", View.RowFilter), If(View Is Nothing, "", View.Sort), DataViewRowState.CurrentRows)
             End If
-            Source.DataSource = View
-            ' A new Base may bring other columns: bind the grid again so that it shows them.
-            If schema AndAlso Grid.DataSource Is Source Then Grid.DataSource = Nothing : Grid.DataSource = Source
+            Show(View)
+        End Sub
+
+        ''' <summary>Puts a list in the grid, binding the grid again so that new columns show.</summary>
+        Private Sub Show(ByVal list As DataView)
+            If Source.DataSource Is list AndAlso Grid.ColumnCount = list.Table.Columns.Count Then Return
+            If Source.DataSource IsNot list Then Source.DataSource = list
+            Grid.DataSource = Nothing : Grid.DataSource = Source
         End Sub
 
         Public Property Filter As String
@@ -165,7 +168,7 @@ Namespace Foxtable
                 Next
                 shown = result
             Next
-            Source.DataSource = New DataView(shown)
+            Show(New DataView(shown))
         End Sub
 
         ''' <summary>Writes the shown rows to an .xls workbook.</summary>
