@@ -62,10 +62,6 @@ Namespace Foxtable
                 Return Nothing
             End Try
         End Function
-
-        Public Function HasMethod(ByVal name As String) As Boolean
-            Return name IsNot Nothing AndAlso Methods.ContainsKey(name)
-        End Function
     End Module
 
     ''' <summary>Runs project function X as method AX of the parts' UserCode.</summary>

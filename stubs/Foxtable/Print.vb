@@ -168,7 +168,6 @@ Namespace Foxtable
         Public ReadOnly Body As New RenderBody
         Public PageHeader As RenderObject
         Public PageFooter As RenderObject
-        Public Shared LastPreview As String
 
         Public Function ToText() As String
             Dim parts As New List(Of String)
@@ -179,9 +178,8 @@ Namespace Foxtable
         End Function
 
         Public Sub Preview()
-            LastPreview = ToText()
             Dim f As New System.Windows.Forms.Form With {.Text = "打印预览", .Width = 800, .Height = 600}
-            f.Controls.Add(New System.Windows.Forms.TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .Text = LastPreview, .Name = "Preview"})
+            f.Controls.Add(New System.Windows.Forms.TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .Text = ToText(), .Name = "Preview"})
             f.ShowDialog()
         End Sub
     End Class
