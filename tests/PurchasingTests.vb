@@ -49,6 +49,9 @@ Public Class PurchasingTests
             t2.Current("数量") = {2, 3}(i) : t2.Current("单价") = {100, 50}(i) : t2.Current("金额") = {200, 150}(i)
         Next
         Assert.False(s.Form("Jcsj12").Opened)
+        Dim menu As ContextMenuStrip = CType(s.Control("Jcsj12", "Table1"), DataGridView).ContextMenuStrip
+        menu.Show(0, 0)
+        Assert.False(menu.Visible)
         Assert.Equal("钢管|B2|根", t2.Current("品名") & "|" & t2.Current("规格") & "|" & t2.Current("单位"))
     End Sub
 

@@ -186,6 +186,9 @@ Namespace Foxtable.WinForm
         Private Function MakeTable(ByVal x As XElement) As System.Windows.Forms.Control
             Dim grid As New Table With {.Width = Number(x.@width, 940), .Height = Number(x.@height, 380), .AllowUserToAddRows = False, .ReadOnly = (x.@readonly = "true")}
             Dim key As String = Name & "_" & x.@name
+            ' The grid's right-click menu.
+            grid.ContextMenuStrip = New ContextMenuStrip
+            grid.ContextMenuStrip.Items.Add("复制", Nothing, Sub() Clipboard.SetDataObject(grid.GetClipboardContent()))
             Dim data As DataTable
             If x.@datatable IsNot Nothing Then
                 data = DataTables(x.@datatable)
@@ -236,9 +239,11 @@ Namespace Foxtable.WinForm
                 End If
             End If
             If x.@BeforeShowContextMenu IsNot Nothing Then
-                AddHandler c.MouseUp, Sub(s, e)
-                                          If e.Button = MouseButtons.Right Then Invoke(x.@BeforeShowContextMenu, New BeforeShowContextMenuEventArgs)
-                                      End Sub
+                AddHandler c.ContextMenuStrip.Opening, Sub(s, e)
+                                                           Dim args As New BeforeShowContextMenuEventArgs
+                                                           Invoke(x.@BeforeShowContextMenu, args)
+                                                           e.Cancel = args.Cancel
+                                                       End Sub
             End If
             If x.@bind IsNot Nothing Then
                 Dim pair() As String = x.@bind.Split("."c)
