@@ -62,6 +62,7 @@ Public Class MoneyTests
             s.Click("Main", "APP010Cb3")
             Assert.Contains("open: " & s.Folder & "Reports\账户信息.xls", s.Output.ToString())
             s.Click("Main", "APP010Cb4")
+            Assert.Contains("账户列表", s.Messages.Last())
             Assert.Contains("1	现金	1000	1000	出纳", s.Messages.Last())
             Assert.Contains("当前合计:  2个结算账户.", s.Messages.Last())
         End Sub)

@@ -202,7 +202,7 @@ Partial Module UserCode
         table.Style.Spacing.Top = 4
 
         ' 标题
-        text.Text = Foxtable.GlobalProperties.DataTables("配置表").DataRows(1)("值") & "入库单列表"
+        text.Text = Foxtable.GlobalProperties.DataTables("配置表").DataRows(1)("值") & "账户列表"
         text.Style.Font = New Font("微软雅黑", 16)
         text.Style.TextAlignHorz = AlignHorzEnum.Center
         doc.Body.Children.Add(text)
