@@ -1,12 +1,5 @@
-Imports System.IO
-Imports System.Reflection
-
 ''' <summary>J13 (Cx_yf), J14, J30–J34: accounts, cash ledger, profit, vehicles, freight.</summary>
 Public Class MoneyTests
-    Private Shared Sub Raise(ByVal c As Object, ByVal method As String)
-        GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
-    End Sub
-
     Private Shared Sub Enter(ByVal s As Session, ByVal prefix As String, ByVal button As String, ByVal ParamArray pairs() As Object)
         For i As Integer = 0 To pairs.Length - 1 Step 2
             s.SetValue("Main", prefix & CStr(pairs(i)), pairs(i + 1))
@@ -27,10 +20,10 @@ Public Class MoneyTests
     End Sub
 
     Private Shared Function Pick(ByVal s As Session, ByVal box As String, ByVal item As String) As Foxtable.WinForm.Form
-        Raise(s.Control("Main", box), "OnClick")
+        Session.Raise(s.Control("Main", box), "OnClick")
         Dim f As Foxtable.WinForm.Form = s.Control("Main", box).DropForm
         f.Controls("ListBox1").SelectedItem = item
-        Raise(f.Controls("ListBox1"), "OnClick")
+        Session.Raise(f.Controls("ListBox1"), "OnClick")
         Return f
     End Function
 
@@ -75,12 +68,12 @@ Public Class MoneyTests
             AddItem(s, "Jcsj8", "利息") : AddItem(s, "Jcsj4", "房租") : AddItem(s, "Jcsj4", "电费") : AddItem(s, "Jcsj2", "一厂")
             s.Form("Main").OpenPage("APP011")
             s.Click("Main", "APP011Cb2")
-            Raise(s.Control("Main", "APP011DropDownBox2"), "OnClick")
+            Session.Raise(s.Control("Main", "APP011DropDownBox2"), "OnClick")
             Dim f As Foxtable.WinForm.Form = s.Form("Fylx")
             Assert.True(f.Opened)
             Assert.Equal({"房租", "电费"}, CType(f.Controls("ListBox1"), ListBox).Items.Cast(Of Object))
             f.Controls("ListBox1").SelectedItem = "电费"
-            Raise(f.Controls("ListBox1"), "OnClick")
+            Session.Raise(f.Controls("ListBox1"), "OnClick")
             Assert.False(f.Opened)
             Pick(s, "APP011DropDownBox1", "利息")
             Pick(s, "APP011DropDownBox3", "一厂")
@@ -265,12 +258,12 @@ Public Class MoneyTests
             s.Form("Main").OpenPage("APP029")
             s.Click("Main", "APP029Cb4")
             Dim box = Function(n As String) s.Control("Cx_yf", n)
-            Raise(box("ComboBox1"), "OnEnter")
+            Session.Raise(box("ComboBox1"), "OnEnter")
             Assert.Equal("一厂|二厂", box("ComboBox1").ComboList)
-            Raise(box("ComboBox2"), "OnEnter")
+            Session.Raise(box("ComboBox2"), "OnEnter")
             Assert.Equal("张三|李四", box("ComboBox2").ComboList)
             s.SetValue("Cx_yf", "ComboBox2", "张三")
-            Raise(box("ComboBox3"), "OnEnter")
+            Session.Raise(box("ComboBox3"), "OnEnter")
             Assert.Equal("京A1|京A2", box("ComboBox3").ComboList)
         End Sub)
     End Sub

@@ -1,19 +1,5 @@
-Imports System.IO
-Imports System.Reflection
-Imports NPOI.HSSF.UserModel
-
 ''' <summary>J13, J15–J21: the to-do list and purchasing.</summary>
 Public Class PurchasingTests
-    Private Shared Function Grid(ByVal s As Session, ByVal name As String, Optional ByVal form As String = "Main") As Foxtable.Table
-        Return s.Control(form, name).Table
-    End Function
-
-    ''' <summary>Raises a protected event method of a WinForms control, as the user's action does.</summary>
-    Private Shared Sub Raise(ByVal c As Object, ByVal method As String, ByVal e As EventArgs)
-        c.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(c, {e})
-        Application.DoEvents()
-    End Sub
-
     ''' <summary>The sheet's cell texts, row by row, of an export under Reports/.</summary>
     Private Shared Function Sheet(ByVal s As Session, ByVal file As String) As String
         Using f As New FileStream(s.Folder & "Reports/" & file, FileMode.Open)
@@ -39,13 +25,13 @@ Public Class PurchasingTests
         s.SetValue("Main", "APP005TextBox210", "CG1")
         s.SetValue("Main", "APP005ComboBox210", "钢厂")
         s.SetValue("Main", "APP005ComboBox211", "一厂")
-        Dim t2 = Grid(s, "APP005Table2") : Dim g2 As DataGridView = s.Control("Main", "APP005Table2")
+        Dim t2 = s.Grid("APP005Table2") : Dim g2 As DataGridView = s.Control("Main", "APP005Table2")
         For i As Integer = 0 To 1
             s.Click("Main", "APP005Cb7")
             Dim col As Integer = g2.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index
-            Raise(g2, "OnCellClick", New DataGridViewCellEventArgs(col, i))
-            Grid(s, "Table1", "Jcsj12").Source.Position = i
-            Raise(s.Control("Jcsj12", "Table1"), "OnCellDoubleClick", New DataGridViewCellEventArgs(0, i))
+            Session.Raise(g2, "OnCellClick", New DataGridViewCellEventArgs(col, i))
+            s.Grid("Table1", "Jcsj12").Source.Position = i
+            Session.Raise(s.Control("Jcsj12", "Table1"), "OnCellDoubleClick", New DataGridViewCellEventArgs(0, i))
             t2.Current("数量") = {2, 3}(i) : t2.Current("单价") = {100, 50}(i) : t2.Current("金额") = {200, 150}(i)
         Next
         Assert.False(s.Form("Jcsj12").Opened)
@@ -60,7 +46,7 @@ Public Class PurchasingTests
         Session.Run(Sub(s)
             s.Login()
             s.Form("Main").OpenPage("APP001")
-            Dim t = Grid(s, "APP001Table1")
+            Dim t = s.Grid("APP001Table1")
             For i As Integer = 1 To 3
                 s.Click("Main", "APP001Cb2")
                 t.Current("事项") = "事" & i
@@ -71,7 +57,7 @@ Public Class PurchasingTests
             Dim g As DataGridView = s.Control("Main", "APP001Table1")
             For i As Integer = 0 To 2
                 Dim e As New DataGridViewCellFormattingEventArgs(0, i, Nothing, GetType(String), New DataGridViewCellStyle)
-                Raise(g, "OnCellFormatting", e)
+                Session.Raise(g, "OnCellFormatting", e)
                 Assert.Equal({"Gray", "Blue", "Red"}(i), e.CellStyle.ForeColor.Name)
             Next
             s.Click("Main", "APP001Cb4")
@@ -159,7 +145,7 @@ Public Class PurchasingTests
         Session.Run(Sub(s)
             s.Login()
             Order(s)
-            Dim t2 = Grid(s, "APP005Table2")
+            Dim t2 = s.Grid("APP005Table2")
             For Each c In {"APP005DateTimePicker210", "APP005TextBox210", "APP005ComboBox210", "APP005ComboBox211"}
                 Dim v = s.Control("Main", c).Value
                 s.SetValue("Main", c, Nothing)
@@ -189,7 +175,7 @@ Public Class PurchasingTests
             Assert.Equal(0L, s.Scalar("select count(*) from 单据主表"))
             s.Click("Main", "APP005Cb9")
             s.Click("Main", "APP005Cb6")
-            Grid(s, "APP005Table1").DataTable.Load()
+            s.Grid("APP005Table1").DataTable.Load()
             s.Click("Main", "APP005Cb3")
             s.Click("Main", "APP005Cb10")
             Assert.Equal("1000|350|0|1350|采购应付|CG1", String.Join("|", s.Query("select 期初,贷方,借方,结余,科目,备注 from 应收应付 order by _Identify desc").Rows(0).ItemArray))
@@ -234,10 +220,10 @@ Public Class PurchasingTests
             s.Form("Main").OpenPage("APP023")
             s.SetValue("Main", "APP023DateTimePicker110", Date.Today.AddDays(-1))
             s.Click("Main", "APP023Cb1")
-            Assert.Equal(2, Grid(s, "APP023Table1").Rows.Count)
+            Assert.Equal(2, s.Grid("APP023Table1").Rows.Count)
             s.SetValue("Main", "APP023Combobox110", "铁厂")
             s.Click("Main", "APP023Cb1")
-            Assert.Equal(700.0, CDbl(Grid(s, "APP023Table1").Rows.Single()("结余应付")))
+            Assert.Equal(700.0, CDbl(s.Grid("APP023Table1").Rows.Single()("结余应付")))
             s.Click("Main", "APP023Cb2")
             Assert.Contains("期初应付", Sheet(s, "应付账款.xls"))
             s.Click("Main", "APP023Cb3")
@@ -255,17 +241,17 @@ Public Class PurchasingTests
             s.Form("Main").OpenPage("APP027")
             s.Click("Main", "APP027Cb2")
             For i As Integer = 1 To 3
-                Raise(s.Control("Cx_cg", "ComboBox" & i), "OnEnter", EventArgs.Empty)
+                Session.Raise(s.Control("Cx_cg", "ComboBox" & i), "OnEnter", EventArgs.Empty)
             Next
             Assert.Equal("钢厂", s.Control("Cx_cg", "ComboBox2").ComboList)
             Assert.Equal("钢板|钢管", s.Control("Cx_cg", "ComboBox3").ComboList)
             s.SetValue("Cx_cg", "ComboBox3", "钢管")
-            Raise(s.Control("Cx_cg", "ComboBox4"), "OnEnter", EventArgs.Empty)
+            Session.Raise(s.Control("Cx_cg", "ComboBox4"), "OnEnter", EventArgs.Empty)
             Assert.Equal("B2", s.Control("Cx_cg", "ComboBox4").ComboList)
             s.SetValue("Cx_cg", "ComboBox3", Nothing)
             s.SetValue("Cx_cg", "ComboBox2", "钢厂")
             s.Click("Cx_cg", "Button1")
-            Dim t = Grid(s, "APP027Table1")
+            Dim t = s.Grid("APP027Table1")
             Assert.Equal({"钢板", "钢管"}, t.Rows.Select(Function(r) CStr(r("品名"))))
             s.Click("Cx_cg", "Button2")
             Assert.Equal(350.0, CDbl(t.Rows.Last()("金额")))

@@ -1,14 +1,8 @@
-Imports Foxtable
-
 ''' <summary>Sales: J13, J15, J22–J26.</summary>
 Public Class SalesTests
-    Private Shared Function Grid(s As Session, name As String) As Foxtable.Table
-        Return CType(s.Control("Main", name), Foxtable.WinForm.Table).Table
-    End Function
-
     ''' <summary>The rows a grid shows, total rows included.</summary>
     Private Shared Function Shown(s As Session, name As String) As List(Of DataRowView)
-        Return Grid(s, name).Source.List.Cast(Of DataRowView).ToList()
+        Return s.Grid(name).Source.List.Cast(Of DataRowView).ToList()
     End Function
 
     Private Shared Sub Customer(s As Session, name As String, ywy As String, amount As Double)
@@ -40,11 +34,11 @@ Public Class SalesTests
         s.SetValue("Main", "APP009ComboBox211", "工地A")
         s.SetValue("Main", "APP009ComboBox212", "一厂")
         s.Click("Main", "APP009Cb7")
-        Dim line As Row = Grid(s, "APP009Table2").Current
+        Dim line As Foxtable.Row = s.Grid("APP009Table2").Current
         line("品名") = "水泥" : line("规格") = "P42" : line("数量") = 2 : line("单价") = 50 : line("金额") = 100
         s.Click("Main", "APP009Cb9")
         s.Click("Main", "APP009Cb6")
-        Grid(s, "APP009Table1").Source.Position = 0
+        s.Grid("APP009Table1").Source.Position = 0
         s.Click("Main", "APP009Cb3")
     End Sub
 
@@ -62,7 +56,7 @@ Public Class SalesTests
             Customer(s, "工地C", "李四", 300)
             Assert.Equal({1000.0, 1500.0}, s.Query("select 一级结余 from 应收应付 where 一级单位 = '张三'").Rows.Cast(Of Data.DataRow).Select(Function(r) CDbl(r(0))))
             s.Click("Main", "APP007Cb1")
-            Dim t = Grid(s, "APP007Table1")
+            Dim t = s.Grid("APP007Table1")
             t.Source.Position = 1
             s.Click("Main", "APP007Cb8")
             Assert.Equal("工地B", s.Control("Main", "APP007TextBox1").Value)
@@ -99,8 +93,8 @@ Public Class SalesTests
             s.Click("Main", "APP009Cb7")
             s.Click("Main", "APP009Cb9")
             Assert.Equal({"请填写销售单日期!", "请填写销售单编号!", "请填写业务员!", "请填写工地名称!", "请填写分厂!", "无效单据,请填写单据明细!", "请检查品名或数量是否有未填写情况!"}, s.Messages)
-            Grid(s, "APP009Table2").Current("品名") = "水泥"
-            Grid(s, "APP009Table2").Current("数量") = 1
+            s.Grid("APP009Table2").Current("品名") = "水泥"
+            s.Grid("APP009Table2").Current("数量") = 1
             s.Click("Main", "APP009Cb9")
             Assert.Equal(1L, s.Scalar("select count(*) from 单据主表 where 单据编号 = 'S1' and 单据类型 = '3'"))
             For i = 0 To 4
@@ -145,8 +139,8 @@ Public Class SalesTests
             s.Form("Main").OpenPage("APP007")
             Customer(s, "工地A", "张三", 1000)
             Slip(s)
-            Grid(s, "APP009Table2").Source.Position = 0
-            s.Form("Jcsj13").OpenDropDown(New Foxtable.WinForm.CellDropDown(Grid(s, "APP009Table2"), "品名"))
+            s.Grid("APP009Table2").Source.Position = 0
+            s.Form("Jcsj13").OpenDropDown(New Foxtable.WinForm.CellDropDown(s.Grid("APP009Table2"), "品名"))
             Assert.Equal("水泥", CType(s.Control("Jcsj13", "Table1"), Foxtable.WinForm.Table).Table.Rows(0)("产品名称"))
             Dim lists As New List(Of String)
             For Each f In {"Cx_xsd", "Cx_ys", "Cx_xs"}
@@ -173,7 +167,7 @@ Public Class SalesTests
             s.SetValue("Cx_xsd", "ComboBox2", "张三")
             CType(s.Control("Cx_xsd", "RadioButton2"), RadioButton).Checked = True
             s.Click("Cx_xsd", "Button1")
-            Dim t = Grid(s, "APP009Table1")
+            Dim t = s.Grid("APP009Table1")
             Assert.Equal(1, t.Rows.Count)
             Assert.Equal("总计", Shown(s, "APP009Table1")(0)("单据编号"))
             s.Click("Cx_xsd", "Button2")
@@ -221,7 +215,7 @@ Public Class SalesTests
             s.Form("Main").OpenPage("APP025")
             s.Click("Main", "APP025Cb1")
             s.Click("Cx_ys", "Button1")
-            Dim t = Grid(s, "APP025Table1")
+            Dim t = s.Grid("APP025Table1")
             Assert.Equal({"总计", "1300"}, Shown(s, "APP025Table1")(0).Row.ItemArray.Select(Function(v) v.ToString()))
             s.SetValue("Cx_ys", "ComboBox2", "张三")
             s.Click("Cx_ys", "Button2")
@@ -244,7 +238,7 @@ Public Class SalesTests
             s.Click("Main", "APP026Cb2")
             s.SetValue("Cx_xs", "ComboBox1", "一厂")
             s.Click("Cx_xs", "Button1")
-            Dim t = Grid(s, "APP026Table1")
+            Dim t = s.Grid("APP026Table1")
             Assert.Equal("工地A", t.Rows.Single()("工地名称"))
             s.Click("Main", "APP026Cb1")
             Assert.Contains("销售明细账.xls", s.Output.ToString())

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports System.Threading
-Imports Mono.Data.Sqlite
-
 ''' <summary>
 ''' Runs the program as its users do: a fresh copy of Project/ opened by the host, forms clicked
 ''' on one UI thread; message boxes and preview windows are recorded and closed.
@@ -77,6 +72,18 @@ Public Class Session
     Public Function Control(ByVal form As String, ByVal name As String) As Object
         Return Foxtable.Forms(form).Controls(name)
     End Function
+
+    ''' <summary>The Foxtable.Table of a form's grid.</summary>
+    Public Function Grid(ByVal name As String, Optional ByVal form As String = "Main") As Foxtable.Table
+        Return CType(Control(form, name), Foxtable.WinForm.Table).Table
+    End Function
+
+    ''' <summary>Raises a protected event method of a WinForms control, as the user's action does.</summary>
+    Public Shared Sub Raise(ByVal c As Object, ByVal method As String, Optional ByVal e As EventArgs = Nothing)
+        e = If(e, EventArgs.Empty)
+        c.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(c, {e})
+        Application.DoEvents()
+    End Sub
 
     Public Sub Click(ByVal form As String, ByVal name As String)
         CType(Control(form, name), Button).PerformClick()

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>J1 start and J2 login.</summary>
 Public Class StartTests
     <Fact>

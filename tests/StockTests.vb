@@ -14,10 +14,6 @@ Public Class StockTests
         Next
     End Sub
 
-    Private Shared Function Grid(ByVal s As Session, ByVal name As String, Optional ByVal form As String = "Main") As Foxtable.Table
-        Return CType(s.Control(form, name), Foxtable.WinForm.Table).Table
-    End Function
-
     ''' <summary>Makes row i of a Main grid current, as a click on it does.</summary>
     Private Shared Sub Pick(ByVal s As Session, ByVal name As String, ByVal i As Integer)
         Dim g As Foxtable.WinForm.Table = s.Control("Main", name)
@@ -46,7 +42,7 @@ Public Class StockTests
     Private Shared Sub Receipt(ByVal s As Session, ByVal number As String, Optional ByVal spec As String = "M6", Optional ByVal qty As Object = 10)
         Put(s, "APP021DateTimePicker210", #12/1/2026#, "APP021TextBox210", number, "APP021ComboBox210", "一厂")
         Tap(s, "APP021Cb7")
-        Dim line As Foxtable.Row = Grid(s, "APP021Table2").Current
+        Dim line As Foxtable.Row = s.Grid("APP021Table2").Current
         line("品名") = "螺钉" : line("规格") = spec : line("单位") = "个" : line("数量") = qty
     End Sub
 
@@ -74,7 +70,7 @@ Public Class StockTests
                         Assert.Equal("全部类别", tree.Nodes(0).Text)
                         Prepare(s, "APP020")
                         Assert.Equal(3L, s.Scalar("select count(*) from 产品表"))
-                        Dim t As Foxtable.Table = Grid(s, "APP020Table1")
+                        Dim t As Foxtable.Table = s.Grid("APP020Table1")
                         Dim names = Function() String.Join(",", t.Rows.Select(Function(r) r("产品名称") & r("规格型号")))
                         tree.SelectedNode = tree.Nodes(0).Nodes("半成品")
                         Assert.Equal("垫片D1", names())
@@ -119,7 +115,7 @@ Public Class StockTests
                         Dim col As Integer = g.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index
                         GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(col, 0)})
                         Assert.True(s.Form("Jcsj14").Opened)
-                        Assert.Equal("螺钉M6|螺钉M8|垫片D1", String.Join("|", Grid(s, "Table1", "Jcsj14").Rows.Select(Function(r) r("产品名称") & r("规格型号"))))
+                        Assert.Equal("螺钉M6|螺钉M8|垫片D1", String.Join("|", s.Grid("Table1", "Jcsj14").Rows.Select(Function(r) r("产品名称") & r("规格型号"))))
                     End Sub)
     End Sub
 
@@ -135,7 +131,7 @@ Public Class StockTests
                         Put(s, "APP021ComboBox210", "一厂")
                         Tap(s, "APP021Cb9", "APP021Cb7", "APP021Cb9")
                         Assert.Equal({"请填写入库单日期!", "请填写入库单编号!", "请填写入库分厂!", "无效单据,请填写单据明细!", "请检查品名或数量是否有未填写情况!"}, s.Messages)
-                        Dim line As Foxtable.Row = Grid(s, "APP021Table2").Current
+                        Dim line As Foxtable.Row = s.Grid("APP021Table2").Current
                         line("品名") = "螺钉" : line("规格") = "M6" : line("数量") = 10
                         Tap(s, "APP021Cb9")
                         Assert.Equal("R1|1|一厂|False|R1|1|螺钉|10", String.Join("|", s.Query("select m.单据编号, m.单据类型, m.分厂, m.记账标志, d.单据编号, d.单据类型, d.品名, d.数量 from 单据主表 m, 单据子表 d").Rows(0).ItemArray))
@@ -147,7 +143,7 @@ Public Class StockTests
                         Tap(s, "APP021Cb1")
                         Pick(s, "APP021Table1", 0)
                         Tap(s, "APP021Cb3")
-                        Assert.Equal("螺钉", Grid(s, "APP021Table2").Rows.Single()("品名"))
+                        Assert.Equal("螺钉", s.Grid("APP021Table2").Rows.Single()("品名"))
                         Tap(s, "APP021Cb6", "APP021Cb4", "APP021Cb5")
                         Assert.Contains("open: " & s.Folder & "Reports\入库单据.xls", s.Output.ToString())
                         Assert.Contains("R1" & vbTab & "一厂", s.Messages.Last())
@@ -188,7 +184,7 @@ Public Class StockTests
                         Tap(s, "APP021Cb9")
                         s.Form("Main").OpenPage("APP022")
                         Tap(s, "APP022Cb2")
-                        Dim t As Foxtable.Table = Grid(s, "APP022Table1")
+                        Dim t As Foxtable.Table = s.Grid("APP022Table1")
                         Dim shown = Function(cols As String) String.Join("|", t.Rows.Select(Function(r) String.Join(",", cols.Split(","c).Select(Function(c) r(c)))))
                         s.Click("Cx_rk", "Button2")
                         Assert.Equal("螺钉,M6,10|螺钉,M8,7|总计,,17", shown("品名,规格,数量"))

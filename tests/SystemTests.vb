@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>J3–J12: password, messages, settings, list editors, backup, restore, initialise, Main's navigation.</summary>
 Public Class SystemTests
     ''' <summary>Chooses a navigation group on Main and clicks one of its entries.</summary>
@@ -221,20 +219,16 @@ Public Class SystemTests
                         Dim edits As Foxtable.DataTable = Foxtable.DataTables("日程表")
                         edits.AddNew()
                         Dim before As Integer = pages.TabPages.Count
-                        DoubleClick(pages)
+                        Session.Raise(pages, "OnDoubleClick")
                         Assert.Equal(before - 1, pages.TabPages.Count)
                         Assert.False(edits.HasChanges())
                         Assert.DoesNotContain(pages.TabPages.Cast(Of TabPage), Function(p) p.Name = "APP005")
                         s.Click("Main", "NAPP005")
                         Assert.Equal("APP005", pages.SelectedTab.Name)
                         pages.SelectedIndex = 0
-                        DoubleClick(pages)
+                        Session.Raise(pages, "OnDoubleClick")
                         Assert.Equal(before, pages.TabPages.Count)
                     End Sub)
     End Sub
 
-    ''' <summary>A user's double-click on the tab strip raises the control's DoubleClick.</summary>
-    Private Shared Sub DoubleClick(ByVal c As Control)
-        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
-    End Sub
 End Class

@@ -1,8 +1,5 @@
 ' Stand-in for the host application's data objects (tables, rows, SQL commands) over SQLite.
 ' Not the host itself.
-Imports System.Text.RegularExpressions
-Imports System.Xml.Linq
-Imports Mono.Data.Sqlite
 
 Namespace Foxtable
 

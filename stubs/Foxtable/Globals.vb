@@ -1,7 +1,5 @@
 ' Stand-in for the host application's global objects, connections, processes and event
 ' arguments. Not the host itself.
-Imports System.IO
-Imports Mono.Data.Sqlite
 
 Namespace Foxtable
 

@@ -1,7 +1,5 @@
 ' Stand-in for the host application's grid tables, table builders, subtotals and Excel export.
 ' Not the host itself.
-Imports System.IO
-Imports NPOI.HSSF.UserModel
 
 Namespace Foxtable
 

@@ -1,8 +1,5 @@
 ' Stand-in for the host application: starts a project folder, loads the parts, runs their
 ' functions and event handlers. Not the host itself.
-Imports System.IO
-Imports System.Reflection
-Imports System.Xml.Linq
 
 Namespace Foxtable
 

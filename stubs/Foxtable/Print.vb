@@ -1,6 +1,5 @@
 ' Stand-in for the host application's printing (PrintDoc) and for the C1.C1Preview print objects.
 ' The preview is a plain window that shows the document as text. Not the host itself.
-Imports C1.C1Preview
 
 Namespace C1.C1Preview
 

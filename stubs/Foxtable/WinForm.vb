@@ -1,6 +1,5 @@
 ' Stand-in for the host application's forms and form controls: real WinForms controls built
 ' from the project definition (Forms.xml). Not the host itself.
-Imports System.Xml.Linq
 
 Namespace Foxtable
 
