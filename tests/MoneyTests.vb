@@ -122,11 +122,11 @@ Public Class MoneyTests
     End Sub
 
     Private Shared Sub ProfitData(ByVal s As Session)
-        Dim d As String = "'" & Date.Today.ToString("yyyy-MM-dd") & " 00:00:00'"
-        s.Query("insert into 单据主表 (单据编号, 单据类型, 单据日期, 分厂) values ('S1','3'," & d & ",'一厂'),('P1','2'," & d & ",'一厂'),('P2','2'," & d & ",'二厂')")
+        Dim d As String = Date.Today.ToString("yyyy-MM-dd 00:00:00")
+        s.Query("insert into 单据主表 (单据编号, 单据类型, 单据日期, 分厂) values ('S1','3',?,'一厂'),('P1','2',?,'一厂'),('P2','2',?,'二厂')", d, d, d)
         s.Query("insert into 单据子表 (单据编号, 单据类型, 金额) values ('S1','3',600),('S1','3',400),('P1','2',600),('P2','2',200),('P1','3',999)")
-        s.Query("insert into 资金表 (日期, 分厂, 支出, 单据类别) values (" & d & ",'一厂',30,'5'),(" & d & ",'三厂',10,'5'),(" & d & ",'一厂',70,'2')")
-        s.Query("insert into 运费登记 (日期, 分厂, 增加应付, 减少应付, 类型) values (" & d & ",'一厂',50,0,'8'),(" & d & ",'一厂',0,40,'9')")
+        s.Query("insert into 资金表 (日期, 分厂, 支出, 单据类别) values (?,'一厂',30,'5'),(?,'三厂',10,'5'),(?,'一厂',70,'2')", d, d, d)
+        s.Query("insert into 运费登记 (日期, 分厂, 增加应付, 减少应付, 类型) values (?,'一厂',50,0,'8'),(?,'一厂',0,40,'9')", d, d)
     End Sub
 
     <Fact>
@@ -137,6 +137,7 @@ Public Class MoneyTests
             s.Form("Main").OpenPage("APP015")
             Enter(s, "APP015", "Cb1", "DateTimePicker110", Date.Today)
             Dim g As DataGridView = Grid(s, "APP015Table1")
+            Assert.Equal({"销售总额", "进货总额", "费用总额", "运输费用"}, {"金额1", "金额2", "金额3", "金额4"}.Select(Function(c) g.Columns(c).HeaderText))
             Dim rows = g.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", {"分厂", "金额1", "金额2", "金额3", "金额4", "利润总额"}.Select(Function(c) r.Cells(c).Value))).ToList()
             Assert.Equal({"一厂|1000|600|30|50|320", "二厂||200|||-200", "三厂|||10||-10", "利润总计|1000|800|40|50|110"}, rows)
             s.Click("Main", "APP015Cb2")
@@ -192,42 +193,14 @@ Public Class MoneyTests
     End Sub
 
     <Fact>
-    Public Sub J34_FreightChargeAndPayment_PayablePerOwner_CxYf()
-        Session.Run(Sub(s)
-            s.Login()
-            AddAccount(s, "现金", 1000)
-            AddVehicle(s, "张三", "京A1")
-            s.Form("Main").OpenPage("APP029")
-            s.Click("Main", "APP029Cb1")
-            Assert.Equal("N", s.Control("Main", "APP029flag").Value)
-            Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "一厂", "ComboBox2", "京A1", "NumericComboBox1", 300)
-            Assert.Equal({"总计", "张三"}, {0, 1}.Select(Function(i) Cell(s, "APP029Table1", i, "车主")))
-            s.Click("Main", "APP029Cb2")
-            Assert.Equal("Y", s.Control("Main", "APP029flag").Value)
-            Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "现金", "ComboBox2", "张三", "NumericComboBox1", 100, "TextBox1", "付清一部分")
-            Assert.Equal(200.0, Cell(s, "APP029Table1", 1, "应付运费"))
-            Assert.Equal(900.0, s.Scalar("select 结余 from 资金表 where 单据类别 = '9'"))
-            s.Click("Main", "APP029Cb3")
-            Assert.Contains("Reports\运费明细.xls", s.Output.ToString())
-            s.Click("Main", "APP029Cb4")
-            s.SetValue("Cx_yf", "ComboBox2", "张三")
-            s.Click("Cx_yf", "Button1")
-            Assert.Equal(2, Grid(s, "APP029Table1").Rows.Count)
-            s.Click("Cx_yf", "Button2")
-            Assert.Equal({"总计", "张三"}, {0, 1}.Select(Function(i) Cell(s, "APP029Table1", i, "车主")))
-            s.Click("Cx_yf", "Button3")
-            Assert.Null(s.Control("Cx_yf", "ComboBox2").Value)
-        End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub J34_FreightSaveRules_RunningBalancePerOwner_Refusals()
+    Public Sub J34_FreightChargesAndPayments_RunningBalancePerOwner_Refusals_CxYf()
         Session.Run(Sub(s)
             s.Login()
             AddAccount(s, "现金", 1000)
             AddVehicle(s, "张三", "京A1") : AddVehicle(s, "张三", "京A2") : AddVehicle(s, "李四", "沪B2")
             s.Form("Main").OpenPage("APP029")
             s.Click("Main", "APP029Cb1")
+            Assert.Equal("N", s.Control("Main", "APP029flag").Value)
             Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "一厂", "NumericComboBox1", 300)
             Assert.Equal("请填写车牌号!", s.Messages.Last())
             Enter(s, "APP029", "Cb6", "ComboBox2", "京A1")
@@ -236,6 +209,7 @@ Public Class MoneyTests
                 Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "二厂", "ComboBox2", c.Split(":"c)(0), "NumericComboBox1", CDbl(c.Split(":"c)(1)))
             Next
             s.Click("Main", "APP029Cb2")
+            Assert.Equal("Y", s.Control("Main", "APP029flag").Value)
             Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "现金", "ComboBox2", "张三")
             Assert.Equal("请填写付款金额!", s.Messages.Last())
             Enter(s, "APP029", "Cb6", "NumericComboBox1", 450)
@@ -245,6 +219,16 @@ Public Class MoneyTests
             Assert.Equal("1000,550,480", s.Scalar("select group_concat(cast(结余 as int)) from 资金表"))
             Assert.Equal(480.0, s.Scalar("select 当前余额 from 账户表"))
             Assert.Equal({"总计:50", "张三:50", "李四:0"}, {0, 1, 2}.Select(Function(i) Cell(s, "APP029Table1", i, "车主") & ":" & Cell(s, "APP029Table1", i, "应付运费")))
+            s.Click("Main", "APP029Cb3")
+            Assert.Contains("Reports\运费明细.xls", s.Output.ToString())
+            s.Click("Main", "APP029Cb4")
+            s.SetValue("Cx_yf", "ComboBox2", "张三")
+            s.Click("Cx_yf", "Button1")
+            Assert.Equal(3, Grid(s, "APP029Table1").Rows.Count)
+            s.Click("Cx_yf", "Button2")
+            Assert.Equal({"总计", "张三"}, {0, 1}.Select(Function(i) Cell(s, "APP029Table1", i, "车主")))
+            s.Click("Cx_yf", "Button3")
+            Assert.Null(s.Control("Cx_yf", "ComboBox2").Value)
         End Sub)
     End Sub
 

@@ -7,19 +7,13 @@ Public Class SalesTests
 
     Private Shared Sub Customer(s As Session, name As String, ywy As String, amount As Double)
         s.Click("Main", "APP007Cb2")
-        s.SetValue("Main", "APP007TextBox1", name)
-        s.SetValue("Main", "APP007ComboBox1", ywy)
-        s.SetValue("Main", "APP007NumericComboBox1", amount)
+        s.SetValue("Main", "APP007TextBox1", name, "APP007ComboBox1", ywy, "APP007NumericComboBox1", amount)
         s.Click("Main", "APP007Cb6")
     End Sub
 
     Private Shared Sub Receipt(s As Session, ywy As String, site As String, amount As Double)
         s.Click("Main", "APP024Cb2")
-        s.SetValue("Main", "APP024DateTimePicker1", #2026-03-01#)
-        s.SetValue("Main", "APP024ComboBox1", "现金")
-        s.SetValue("Main", "APP024ComboBox2", ywy)
-        s.SetValue("Main", "APP024ComboBox3", site)
-        s.SetValue("Main", "APP024NumericComboBox1", amount)
+        s.SetValue("Main", "APP024DateTimePicker1", #2026-03-01#, "APP024ComboBox1", "现金", "APP024ComboBox2", ywy, "APP024ComboBox3", site, "APP024NumericComboBox1", amount)
         s.Click("Main", "APP024Cb6")
     End Sub
 
@@ -28,16 +22,11 @@ Public Class SalesTests
         s.Query("insert into 产品表 (产品名称,规格型号,产品类别,计量单位,当前库存) values ('水泥','P42','产成品','吨',10)")
         s.Form("Main").OpenPage("APP009")
         s.Click("Main", "APP009Cb2")
-        s.SetValue("Main", "APP009DateTimePicker210", #2026-03-01#)
-        s.SetValue("Main", "APP009TextBox210", "S1")
-        s.SetValue("Main", "APP009ComboBox210", "张三")
-        s.SetValue("Main", "APP009ComboBox211", "工地A")
-        s.SetValue("Main", "APP009ComboBox212", "一厂")
+        s.SetValue("Main", "APP009DateTimePicker210", #2026-03-01#, "APP009TextBox210", "S1", "APP009ComboBox210", "张三", "APP009ComboBox211", "工地A", "APP009ComboBox212", "一厂")
         s.Click("Main", "APP009Cb7")
         Dim line As Foxtable.Row = s.Grid("APP009Table2").Current
         line("品名") = "水泥" : line("规格") = "P42" : line("数量") = 2 : line("单价") = 50 : line("金额") = 100
-        s.Click("Main", "APP009Cb9")
-        s.Click("Main", "APP009Cb6")
+        s.Click("Main", "APP009Cb9", "APP009Cb6")
         s.Grid("APP009Table1").Source.Position = 0
         s.Click("Main", "APP009Cb3")
     End Sub
@@ -71,7 +60,7 @@ Public Class SalesTests
             tree.SelectedNode = tree.Nodes(0)
             Assert.Equal(3, t.Rows.Count)
             s.Click("Main", "APP007Cb3")
-            Assert.Contains("客户", s.Output.ToString())
+            Assert.Equal("客户名称|客户类型|客户地址|业务员|老板|电话|手机|期初金额|启用|备注|1|工地A|1|张三|1000|False|2|工地B|1|北路1号|张三|500|False|3|工地C|1|李四|300|False", s.Sheet("客户资料.xls"))
             s.Click("Main", "APP007Cb4")
             Assert.Contains("北路1号", s.Messages.Last())
         End Sub)
@@ -89,9 +78,7 @@ Public Class SalesTests
                 s.Click("Main", "APP009Cb9")
                 s.SetValue("Main", "APP009" & boxes(i), values(i))
             Next
-            s.Click("Main", "APP009Cb9")
-            s.Click("Main", "APP009Cb7")
-            s.Click("Main", "APP009Cb9")
+            s.Click("Main", "APP009Cb9", "APP009Cb7", "APP009Cb9")
             Assert.Equal({"请填写销售单日期!", "请填写销售单编号!", "请填写业务员!", "请填写工地名称!", "请填写分厂!", "无效单据,请填写单据明细!", "请检查品名或数量是否有未填写情况!"}, s.Messages)
             s.Grid("APP009Table2").Current("品名") = "水泥"
             s.Grid("APP009Table2").Current("数量") = 1
@@ -117,10 +104,9 @@ Public Class SalesTests
             Assert.Equal(8.0, s.Scalar("select 当前库存 from 产品表"))
             Dim r = s.Query("select 期初, 贷方, 结余, 一级结余 from 应收应付 where 科目 = '销售应收'").Rows(0)
             Assert.Equal({1000.0, 100.0, 1100.0, 1100.0}, r.ItemArray.Select(Function(v) CDbl(v)))
-            s.Click("Main", "APP009Cb6")
             s.Click("Main", "APP009Cb11")
             Assert.Equal("单据已记账,无法删除!", s.Messages.Last())
-            s.Click("Main", "APP009Cb4")
+            s.Click("Main", "APP009Cb6", "APP009Cb4")
             Assert.Contains("销售单据.xls", s.Output.ToString())
             s.Click("Main", "APP009Cb5")
             Assert.Contains("S1", s.Messages.Last())
@@ -139,37 +125,54 @@ Public Class SalesTests
             s.Form("Main").OpenPage("APP007")
             Customer(s, "工地A", "张三", 1000)
             Slip(s)
-            s.Grid("APP009Table2").Source.Position = 0
-            s.Form("Jcsj13").OpenDropDown(New Foxtable.WinForm.CellDropDown(s.Grid("APP009Table2"), "品名"))
-            Assert.Equal("水泥", CType(s.Control("Jcsj13", "Table1"), Foxtable.WinForm.Table).Table.Rows(0)("产品名称"))
+            Dim g2 As DataGridView = s.Control("Main", "APP009Table2")
+            Session.Raise(g2, "OnCellClick", New DataGridViewCellEventArgs(g2.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index, 0))
+            Assert.Equal("水泥", s.Grid("Table1", "Jcsj13").Rows(0)("产品名称"))
+            Dim menu As ContextMenuStrip = CType(s.Control("Jcsj13", "Table1"), DataGridView).ContextMenuStrip
+            menu.Show(0, 0)
+            Assert.False(menu.Visible)
+            Session.Raise(s.Control("Jcsj13", "Table1"), "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))
+            Assert.False(s.Form("Jcsj13").Opened)
+            Assert.Equal("水泥|P42|吨", String.Join("|", {"品名", "规格", "单位"}.Select(Function(c) s.Grid("APP009Table2").Current(c))))
             Dim lists As New List(Of String)
-            For Each f In {"Cx_xsd", "Cx_ys", "Cx_xs"}
-                s.Form(f).Show()
-                If f = "Cx_xs" Then s.SetValue(f, "ComboBox4", "水泥")
-                For i = 1 To 5
-                    If Not s.Form(f).Controls.Contains("ComboBox" & i) Then Continue For
-                    CType(s.Control(f, "ComboBox" & i), Control).Focus()
-                    Application.DoEvents()
-                    lists.Add(s.Control(f, "ComboBox" & i).ComboList)
-                Next
+            For Each box In "Cx_xsd.ComboBox1 Cx_xsd.ComboBox2 Cx_xsd.ComboBox3 Cx_ys.ComboBox2 Cx_ys.ComboBox3 Cx_xs.ComboBox1 Cx_xs.ComboBox2 Cx_xs.ComboBox3 Cx_xs.ComboBox4 Cx_xs.ComboBox5".Split(" "c)
+                Dim n() As String = box.Split("."c)
+                s.Form(n(0)).Show()
+                If n(0) = "Cx_xs" Then s.SetValue(n(0), "ComboBox4", "水泥")
+                CType(s.Control(n(0), n(1)), Control).Focus()
+                Application.DoEvents()
+                lists.Add(s.Control(n(0), n(1)).ComboList)
             Next
             Assert.Equal({"一厂", "张三", "工地A", "张三", "工地A", "一厂", "张三", "工地A", "水泥", "P42"}, lists)
         End Sub)
     End Sub
 
     <Fact>
-    Public Sub J23CxXsdListsSlipsWithTotal()
+    Public Sub J23CxXsdTotalsTheSlipsLinesAndOpensAChosenSlip()
         Session.Run(Sub(s)
             s.Login()
-            Slip(s)
-            s.Click("Main", "APP009Cb6")
-            s.Click("Main", "APP009Cb1")
+            s.Form("Main").OpenPage("APP009")
+            s.Click("Main", "APP009Cb2")
+            For Each doc In {({"S1", "5:1550"}), ({"S2", "3:3000", "2:1600"})}
+                s.SetValue("Main", "APP009DateTimePicker210", #2026-03-01#, "APP009TextBox210", doc(0), "APP009ComboBox210", "张三", "APP009ComboBox211", "工地A", "APP009ComboBox212", "一厂")
+                For Each l In doc.Skip(1)
+                    s.Click("Main", "APP009Cb7")
+                    s.Grid("APP009Table2").Current("品名") = "水泥"
+                    s.Grid("APP009Table2").Current("数量") = CDbl(l.Split(":"c)(0)) : s.Grid("APP009Table2").Current("金额") = CDbl(l.Split(":"c)(1))
+                Next
+                s.Click("Main", "APP009Cb9")
+            Next
+            s.Click("Main", "APP009Cb6", "APP009Cb1")
             s.SetValue("Cx_xsd", "ComboBox2", "张三")
             CType(s.Control("Cx_xsd", "RadioButton2"), RadioButton).Checked = True
             s.Click("Cx_xsd", "Button1")
             Dim t = s.Grid("APP009Table1")
-            Assert.Equal(1, t.Rows.Count)
-            Assert.Equal("总计", Shown(s, "APP009Table1")(0)("单据编号"))
+            Assert.Equal(2, t.Rows.Count)
+            Assert.Equal("总计|10|6150", String.Join("|", {"单据编号", "总数量", "总金额"}.Select(Function(c) Shown(s, "APP009Table1")(0)(c))))
+            t.Source.Position = 2
+            s.Click("Main", "APP009Cb3")
+            Assert.Equal("S2", s.Control("Main", "APP009TextBox210").Value)
+            Assert.Equal(2, s.Grid("APP009Table2").Rows.Count)
             s.Click("Cx_xsd", "Button2")
             Assert.Null(s.Control("Cx_xsd", "ComboBox2").Value)
         End Sub)
@@ -184,8 +187,7 @@ Public Class SalesTests
             s.Form("Main").OpenPage("APP007")
             Customer(s, "工地A", "张三", 1000)
             s.Form("Main").OpenPage("APP024")
-            s.Click("Main", "APP024Cb2")
-            s.Click("Main", "APP024Cb6")
+            s.Click("Main", "APP024Cb2", "APP024Cb6")
             Assert.Equal("请填写收款日期!", s.Messages.Last())
             Receipt(s, "张三", "工地A", 300)
             Receipt(s, "张三", Nothing, 100)
@@ -195,11 +197,10 @@ Public Class SalesTests
             Assert.Equal({"业务员回款", "", "100", "", "700", "600"}, rows(1).ItemArray.Select(Function(v) v.ToString()))
             Assert.Equal({500.0, 600.0}, s.Query("select 结余 from 资金表 where 科目 = '销售回款'").Rows.Cast(Of Data.DataRow).Select(Function(r) CDbl(r(0))))
             s.SetValue("Main", "APP024Combobox110", "现金")
-            s.Click("Main", "APP024Cb1")
-            s.Click("Main", "APP024Cb5")
+            s.Click("Main", "APP024Cb1", "APP024Cb5")
             Assert.Equal(400.0, Shown(s, "APP024Table1")(0)("金额"))
             s.Click("Main", "APP024Cb3")
-            Assert.Contains(".xls", s.Output.ToString())
+            Assert.Equal("日期|单据类型|账户|一级单位|二级单位|金额|备注|1|总计|400|2|03/01/2026|3|现金|张三|100|3|03/01/2026|3|现金|张三|工地A|300", s.Sheet("收款单据.xls"))
             s.Click("Main", "APP024Cb4")
             Assert.Contains("300", s.Messages.Last())
         End Sub)

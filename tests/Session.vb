@@ -85,13 +85,19 @@ Public Class Session
         Application.DoEvents()
     End Sub
 
-    Public Sub Click(ByVal form As String, ByVal name As String)
-        CType(Control(form, name), Button).PerformClick()
-        Application.DoEvents()
+    ''' <summary>Clicks a form's buttons in order.</summary>
+    Public Sub Click(ByVal form As String, ByVal ParamArray names() As String)
+        For Each name As String In names
+            CType(Control(form, name), Button).PerformClick()
+            Application.DoEvents()
+        Next
     End Sub
 
-    Public Sub SetValue(ByVal form As String, ByVal name As String, ByVal value As Object)
-        Control(form, name).Value = value
+    ''' <summary>Sets a form's controls: name, value, name, value, …</summary>
+    Public Sub SetValue(ByVal form As String, ByVal ParamArray pairs() As Object)
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            Control(form, pairs(i)).Value = pairs(i + 1)
+        Next
     End Sub
 
     ''' <summary>Logs in with the given password and opens Main.</summary>
@@ -102,17 +108,26 @@ Public Class Session
     End Sub
 
     ''' <summary>Runs a query on the project's database file.</summary>
-    Public Function Query(ByVal text As String) As System.Data.DataTable
+    Public Function Query(ByVal text As String, ByVal ParamArray values() As Object) As System.Data.DataTable
         Using cn As New SqliteConnection("Data Source=" & Folder & "bin/data.mdb")
             Dim t As New System.Data.DataTable
             Using a As New SqliteDataAdapter(text, cn)
+                For Each v As Object In values : a.SelectCommand.Parameters.Add(New SqliteParameter With {.Value = v}) : Next
                 a.Fill(t)
             End Using
             Return t
         End Using
     End Function
 
-    Public Function Scalar(ByVal text As String) As Object
-        Return Query(text).Rows(0)(0)
+    ''' <summary>The sheet's cell texts, row by row, of an export under Reports/.</summary>
+    Public Function Sheet(ByVal file As String) As String
+        Using f As New FileStream(Folder & "Reports/" & file, FileMode.Open)
+            Dim sh = New HSSFWorkbook(f).GetSheetAt(0)
+            Return String.Join("|", Enumerable.Range(0, sh.LastRowNum + 1).SelectMany(Function(i) sh.GetRow(i).Cells.Select(Function(c) c.ToString())))
+        End Using
+    End Function
+
+    Public Function Scalar(ByVal text As String, ByVal ParamArray values() As Object) As Object
+        Return Query(text, values).Rows(0)(0)
     End Function
 End Class

@@ -66,6 +66,8 @@ Public Class SystemTests
                         s.Login()
                         Nav(s, 0, "NAPP016")
                         Assert.Equal(CStr(s.Scalar("select 值 from 配置表 order by _Identify limit 1 offset 1")), s.Control("Xtxx", "TextBox2").Text)
+                        s.Click("Xtxx", "Button5")
+                        Assert.True(s.Form("Xtbf").Opened)
                         s.SetValue("Xtxx", "TextBox2", "新星公司")
                         s.Click("Xtxx", "Button6")
                         Assert.False(s.Form("Xtxx").Opened)
@@ -91,7 +93,7 @@ Public Class SystemTests
                             Next
                             Assert.Equal("该项目已经存在!", Tsxx(s))
                             s.Click("Tsxx", "Button1")
-                            Assert.Equal(1, CInt(s.Scalar("select count(*) from 配置表 where 项目 = '" & f.Item3 & "' and 值 = '新项'")))
+                            Assert.Equal(1, CInt(s.Scalar("select count(*) from 配置表 where 项目 = ? and 值 = '新项'", f.Item3)))
                             Assert.Equal(1, Items(s, f.Item2).Where(Function(x) x = "新项").Count())
                             s.Click(f.Item2, "Button2")
                             Assert.DoesNotContain("新项", Items(s, f.Item2))
@@ -103,8 +105,9 @@ Public Class SystemTests
                         s.SetValue("Jcsj9", "TextBox1", "钢材") : s.Click("Jcsj9", "Button1")
                         s.SetValue("Jcsj9", "TextBox1", "木材") : s.Click("Jcsj9", "Button1")
                         Assert.Equal({"钢材", "木材"}, Tree(s, "APP020TreeView1"))
-                        Dim p As Foxtable.DataRow = Foxtable.DataTables("产品表").AddNew()
-                        p("产品名称") = "角钢" : p("产品类别") = "钢材" : p.Save()
+                        s.Click("Main", "APP020Cb2")
+                        s.SetValue("Main", "APP020TextBox1", "角钢", "APP020TextBox2", "L5", "APP020ComboBox1", "钢材", "APP020TextBox3", "根", "APP020NumericComboBox2", 3)
+                        s.Click("Main", "APP020Cb6")
                         s.Control("Jcsj9", "ListBox1").SelectedItem = "钢材"
                         s.Click("Jcsj9", "Button2")
                         Assert.Equal("此类别已有商品,不能删除!", Tsxx(s))
@@ -147,8 +150,6 @@ Public Class SystemTests
                         s.Click("Xtbf", "Button4")
                         Assert.Equal("数据恢复完毕!", Tsxx(s))
                         Assert.Equal(0, CInt(s.Scalar("select count(*) from 配置表 where 值 = '二厂'")))
-                        Dim cmd As New Foxtable.SQLCommand With {.ConnectionName = "erp", .CommandText = "select count(*) from {配置表} where 值 = '二厂'"}
-                        Assert.Equal(0, CInt(cmd.ExecuteScalar()))
                     End Sub)
     End Sub
 
@@ -212,9 +213,7 @@ Public Class SystemTests
                         Dim pages As TabControl = s.Control("Main", "TabControl1")
                         s.Control("Main", "TabControl3").SelectedIndex = 2
                         Assert.Equal(2, s.Control("Main", "TabControl2").SelectedIndex)
-                        s.Click("Main", "NAPP004")
-                        s.Click("Main", "NAPP006")
-                        s.Click("Main", "NAPP005")
+                        s.Click("Main", "NAPP004", "NAPP006", "NAPP005")
                         Assert.Equal("APP005", pages.SelectedTab.Name)
                         Dim edits As Foxtable.DataTable = Foxtable.DataTables("日程表")
                         edits.AddNew()

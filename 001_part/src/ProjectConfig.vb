@@ -15,20 +15,8 @@ Public Class ProjectConfig
     Public Shared Sub SaveConfigValue(ByVal name As String, ByVal value As String)
         Dim path As String = Foxtable.GlobalProperties.ProjectPath & "bin\project.cfg"
         Dim lines As New System.Collections.Generic.List(Of String)
-        Dim found As Boolean = False
-        If System.IO.File.Exists(path) Then
-            For Each line As String In System.IO.File.ReadAllLines(path)
-                Dim p As Integer = line.IndexOf("="c)
-                If p > 0 AndAlso line.Substring(0, p) = name Then
-                    ' The first line of this name takes the new value; any repeats are dropped.
-                    If found = False Then lines.Add(name & "=" & value)
-                    found = True
-                Else
-                    lines.Add(line)
-                End If
-            Next
-        End If
-        If found = False Then lines.Add(name & "=" & value)
+        If System.IO.File.Exists(path) Then lines.AddRange(System.IO.File.ReadAllLines(path).Where(Function(l) Not l.StartsWith(name & "=")))
+        lines.Add(name & "=" & value)
         System.IO.File.WriteAllLines(path, lines.ToArray())
     End Sub
 

@@ -66,6 +66,9 @@ Partial Module UserCode
             End If
         Next
 
+        ' The header holds the sums of its lines.
+        Table0.Current("总数量") = Table1.DataTable.Compute("Sum(数量)")
+        Table0.Current("总金额") = Table1.DataTable.Compute("Sum(金额)")
         ' Both saves happen only after every check passes. Details are written before the master
         ' table.
         Table1.DataTable.Save()

@@ -145,6 +145,9 @@ Partial Public Module UserCode
             End If
         Next
 
+        ' The header holds the sums of its lines.
+        Table1.Current("总数量") = Table2.DataTable.Compute("Sum(数量)")
+        Table1.Current("总金额") = Table2.DataTable.Compute("Sum(金额)")
         ' Both saves run only after every check above has passed. Any failed check returns before
         ' this point, so nothing is written.
         Table2.DataTable.Save()

@@ -92,6 +92,10 @@ Partial Public Module UserCode
         ' row was saved above.
         Execute("APP006Cb7")
     End Function
+    ''' <summary>
+    ''' APP006 的“新增”按钮
+    ''' </summary>
+
     Function AAPP006CB2(ByVal ParamArray Args() As System.Object) As System.Object
         Var("Pcode") = "APP006"
         Var("Pgrid") = "付款业务"
@@ -104,10 +108,6 @@ Partial Public Module UserCode
         f.Controls(Var("Pcode") & "flag").value = "N"
         sc.Panel1.Collapsed = False
     End Function
-    ''' <summary>
-    ''' APP006 的“新增”按钮
-    ''' </summary>
-
     Function AAPP006CB7(ByVal ParamArray Args() As System.Object) As System.Object
         Var("Pcode") = "APP006"
         Var("Pgrid") = "付款业务"

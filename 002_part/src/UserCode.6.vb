@@ -149,6 +149,9 @@ Partial Module UserCode
             End If
         Next
 
+        ' The header holds the sums of its lines.
+        MT.Current("总数量") = DT.DataTable.Compute("Sum(数量)")
+        MT.Current("总金额") = DT.DataTable.Compute("Sum(金额)")
         ' Every check above returns before this point, so an invalid order writes nothing. Details
         ' are saved before the header, and APP009Cb2 runs only after both saves.
         DT.DataTable.Save()

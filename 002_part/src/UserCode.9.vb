@@ -196,7 +196,7 @@ Partial Public Module UserCode
         Dim ArrItemName() As String = str2.Split(",")
         Dim i As Integer
         For i = 0 To ArrControlName.Length - 1
-            If Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).value Is Nothing Then
+            If Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).value = Nothing Then
                 Windows.Forms.MessageBox.Show("请填写" & ArrItemName(i) & "!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).Select()
                 Return Nothing
@@ -277,7 +277,7 @@ Partial Public Module UserCode
         Main.Controls(GlobalProperties.Vars.Var("Pcode") & "ComboBox1").ComboList = GlobalProperties.DataTables("配置表").GetComboListString("值", "项目 = 'HPLB'")
         '控件绑定到当前行
         For i As Integer = 0 To ArrControlName.Length - 1
-            Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).BindingField = "Main_" & GlobalProperties.Vars.Var("Pcode") & "Table1." & ArrItemName(i)
+            Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).BindingField = Main.Controls(GlobalProperties.Vars.Var("Pcode") & "Table1").Table.Name & "." & ArrItemName(i)
         Next
         For i As Integer = 1 To 5
             Main.Controls(GlobalProperties.Vars.Var("Pcode") & "Cb" & i).Enabled = False

@@ -151,25 +151,10 @@ Namespace Foxtable.WinForm
 
     Public Class Label
         Inherits System.Windows.Forms.Label
-
-        Public Property Value As Object
-            Get
-                Return Text
-            End Get
-            Set(ByVal v As Object)
-                Text = If(v Is Nothing, "", CStr(v))
-            End Set
-        End Property
     End Class
 
     Public Class ListBox
         Inherits System.Windows.Forms.ListBox
-
-        Public ReadOnly Property Value As Object
-            Get
-                Return SelectedItem
-            End Get
-        End Property
     End Class
 
     Public Class TreeView

@@ -105,10 +105,6 @@ Namespace Foxtable
             Items(t.Name) = t
         End Sub
 
-        Public Function Contains(ByVal name As String) As Boolean
-            Return Items.ContainsKey(name)
-        End Function
-
         Public Sub Clear()
             Items.Clear()
         End Sub
@@ -173,8 +169,10 @@ Namespace Foxtable
 
         Friend Sub SaveRow(ByVal r As System.Data.DataRow)
             If r.RowState = System.Data.DataRowState.Unchanged OrElse r.RowState = System.Data.DataRowState.Detached Then Return
+            ' An update writes only the columns that changed.
+            Dim cols As List(Of System.Data.DataColumn) = Base.Columns.Cast(Of System.Data.DataColumn).Where(Function(c) c.ColumnName <> "_Identify" AndAlso c.Expression = "" AndAlso (r.RowState <> System.Data.DataRowState.Modified OrElse Not Equals(r(c, System.Data.DataRowVersion.Original), r(c)))).ToList()
+            If r.RowState = System.Data.DataRowState.Modified AndAlso cols.Count = 0 Then r.AcceptChanges() : Return
             Using cn As SqliteConnection = Connections.Open(ConnectionName), cmd As New SqliteCommand("", cn)
-                Dim cols As List(Of System.Data.DataColumn) = Base.Columns.Cast(Of System.Data.DataColumn).Where(Function(c) c.ColumnName <> "_Identify" AndAlso c.Expression = "").ToList()
                 If r.RowState = System.Data.DataRowState.Deleted Then
                     cmd.CommandText = "delete from [" & SourceTable & "] where [_Identify] = ?"
                     Bind(cmd, r("_Identify", System.Data.DataRowVersion.Original))
@@ -307,10 +305,6 @@ Namespace Foxtable
             Owner.Base.Columns.Add(name, type, expression)
             Owner.Refresh()
         End Sub
-
-        Public Function Contains(ByVal name As String) As Boolean
-            Return Owner.Base.Columns.Contains(name)
-        End Function
     End Class
 
     ''' <summary>One row of a DataTable.</summary>

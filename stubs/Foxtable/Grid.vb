@@ -6,16 +6,10 @@ Namespace Foxtable
     Public Enum JoinModeEnum
         InnerJoin
         LeftJoin
-        RightJoin
-        FullJoin
     End Enum
 
     Public Enum AggregateEnum
         Sum
-        Count
-        Average
-        Max
-        Min
     End Enum
 
     Public Class TableCollection
@@ -63,8 +57,10 @@ Namespace Foxtable
         ''' <summary>Puts a list in the grid, binding the grid again so that new columns show.</summary>
         Private Sub Show(ByVal list As DataView)
             If Source.DataSource Is list AndAlso Grid.ColumnCount = list.Table.Columns.Count Then Return
+            ' The grid lets go first, so that no current cell stays on a row that the new list lacks.
+            Grid.DataSource = Nothing
             If Source.DataSource IsNot list Then Source.DataSource = list
-            Grid.DataSource = Nothing : Grid.DataSource = Source
+            Grid.DataSource = Source
         End Sub
 
         Public Property Filter As String
@@ -96,7 +92,11 @@ Namespace Foxtable
         Public ReadOnly Property Current As Row
             Get
                 Dim v As DataRowView = TryCast(Source.Current, DataRowView)
-                Return If(v Is Nothing OrElse v.Row.Table IsNot DataTable.Base, Nothing, New Row(DataTable, v.Row))
+                If v Is Nothing Then Return Nothing
+                Dim r As System.Data.DataRow = v.Row
+                ' A subtotal view shows copies: the data row behind one has its _Identify, a total row none.
+                If r.Table IsNot DataTable.Base Then r = If(r.Table.Columns.Contains("_Identify") AndAlso Not r.IsNull("_Identify"), DataTable.Base.Select("_Identify = " & r("_Identify")).FirstOrDefault(), Nothing)
+                Return If(r Is Nothing, Nothing, New Row(DataTable, r))
             End Get
         End Property
 
@@ -158,7 +158,7 @@ Namespace Foxtable
                     total(head) = g.Caption
                     For Each c As String In g.TotalOn.Split(","c)
                         Dim values As IEnumerable(Of Double) = members.Where(Function(r) Not r.IsNull(c)).Select(Function(r) CDbl(r(c)))
-                        total(c) = If(g.Aggregate = AggregateEnum.Count, values.Count(), values.Sum())
+                        total(c) = values.Sum()
                     Next
                     If GroupAboveData Then result.Rows.Add(total)
                     members.ForEach(Sub(r) result.ImportRow(r))
@@ -293,7 +293,7 @@ Namespace Foxtable
         ''' <summary>Joins another source on a key: its other columns are added, unmatched keys become new rows.</summary>
         Public Sub Combine(ByVal key As String, ByVal other As fxDataSource, ByVal otherKey As String)
             For Each c As System.Data.DataColumn In other.Base.Columns
-                If c.ColumnName <> otherKey AndAlso Not Base.Columns.Contains(c.ColumnName) Then Base.Columns.Add(c.ColumnName, c.DataType)
+                If c.ColumnName <> otherKey AndAlso Not Base.Columns.Contains(c.ColumnName) Then Base.Columns.Add(c.ColumnName, c.DataType).Caption = c.Caption
             Next
             For Each o As System.Data.DataRow In other.Base.Rows
                 Dim r As System.Data.DataRow = Base.Rows.Cast(Of System.Data.DataRow).FirstOrDefault(Function(x) Equals(x(key), o(otherKey)))

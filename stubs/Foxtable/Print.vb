@@ -7,14 +7,11 @@ Namespace C1.C1Preview
         Left
         Center
         Right
-        Justify
         Near = Left
         Far = Right
     End Enum
 
     Public Enum TableHeaderEnum
-        None
-        Page
         All
     End Enum
 
@@ -24,7 +21,7 @@ Namespace C1.C1Preview
     End Class
 
     Public Class Sides
-        Public All, Top, Bottom, Left, Right As Object
+        Public All, Top, Bottom, Right As Object
     End Class
 
     Public Class Style

@@ -269,10 +269,6 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
-        Public Function Contains(ByVal name As String) As Boolean
-            Return Owner.Named.ContainsKey(name)
-        End Function
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Owner.Named.Values.Select(Function(c) New Control(c)).GetEnumerator()
         End Function
@@ -302,22 +298,27 @@ Namespace Foxtable.WinForm
         Private ReadOnly Column As String
         Private ReadOnly Control As Object
         Private Busy As Boolean
+        ' The handlers, kept so that Detach removes the very delegates that were added.
+        Private ReadOnly OnCurrent As EventHandler = Sub() Show()
+        Private ReadOnly OnList As System.ComponentModel.ListChangedEventHandler = Sub() Show()
+        Private ReadOnly OnEdit As EventHandler = Sub() Write()
 
         Public Sub New(ByVal table As Foxtable.Table, ByVal column As String, ByVal control As System.Windows.Forms.Control)
             Me.Table = table : Me.Column = column : Me.Control = control
-            AddHandler table.Source.CurrentChanged, AddressOf Show
-            AddHandler table.Source.ListChanged, AddressOf Show
-            AddHandler control.TextChanged, AddressOf Write
-            If TypeOf control Is System.Windows.Forms.CheckBox Then AddHandler CType(control, System.Windows.Forms.CheckBox).CheckedChanged, AddressOf Write
-            If TypeOf control Is System.Windows.Forms.DateTimePicker Then AddHandler CType(control, System.Windows.Forms.DateTimePicker).ValueChanged, AddressOf Write
+            AddHandler table.Source.CurrentChanged, OnCurrent
+            AddHandler table.Source.ListChanged, OnList
+            AddHandler control.TextChanged, OnEdit
+            If TypeOf control Is System.Windows.Forms.CheckBox Then AddHandler CType(control, System.Windows.Forms.CheckBox).CheckedChanged, OnEdit
+            If TypeOf control Is System.Windows.Forms.DateTimePicker Then AddHandler CType(control, System.Windows.Forms.DateTimePicker).ValueChanged, OnEdit
             Show()
         End Sub
 
         Public Sub Detach()
-            RemoveHandler Table.Source.CurrentChanged, AddressOf Show
-            RemoveHandler Table.Source.ListChanged, AddressOf Show
-            RemoveHandler CType(Control, System.Windows.Forms.Control).TextChanged, AddressOf Write
-            If TypeOf Control Is System.Windows.Forms.CheckBox Then RemoveHandler CType(Control, System.Windows.Forms.CheckBox).CheckedChanged, AddressOf Write
+            RemoveHandler Table.Source.CurrentChanged, OnCurrent
+            RemoveHandler Table.Source.ListChanged, OnList
+            RemoveHandler CType(Control, System.Windows.Forms.Control).TextChanged, OnEdit
+            If TypeOf Control Is System.Windows.Forms.CheckBox Then RemoveHandler CType(Control, System.Windows.Forms.CheckBox).CheckedChanged, OnEdit
+            If TypeOf Control Is System.Windows.Forms.DateTimePicker Then RemoveHandler CType(Control, System.Windows.Forms.DateTimePicker).ValueChanged, OnEdit
         End Sub
 
         ''' <summary>Binds a control to "Table.Column" of Tables (empty: unbinds); used by BindingField.</summary>
