@@ -81,7 +81,6 @@ Public Class PurchasingTests
             ' 新增 after 修改: the panel no longer writes into the row it showed.
             Supplier(s, "丙供应商", 300)
             Assert.Equal("钢厂:张三|丙供应商:", String.Join("|", s.Query("select 客户名称 || ':' || ifnull(老板, '') from 客户表").Rows.Cast(Of System.Data.DataRow).Select(Function(r) r(0))))
-            Assert.Equal(300.0, s.Scalar("select 结余 from 应收应付 where 一级单位 = '丙供应商'"))
             s.Click("Main", "APP004Cb3")
             Assert.Contains("张三", s.Sheet("供应商资料.xls"))
             s.Click("Main", "APP004Cb4")

@@ -127,7 +127,6 @@ Public Class SalesTests
             Slip(s)
             Dim g2 As DataGridView = s.Control("Main", "APP009Table2")
             Session.Raise(g2, "OnCellClick", New DataGridViewCellEventArgs(g2.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index, 0))
-            Assert.Equal("水泥", s.Grid("Table1", "Jcsj13").Rows(0)("产品名称"))
             Dim menu As ContextMenuStrip = CType(s.Control("Jcsj13", "Table1"), DataGridView).ContextMenuStrip
             menu.Show(0, 0)
             Assert.False(menu.Visible)

@@ -123,6 +123,13 @@ Namespace Foxtable.WinForm
                 If Not Equals(before, Value) Then OnValueChanged(EventArgs.Empty)
             End Set
         End Property
+
+        ' Mono's picker checks and unchecks its box (click, space) without a ValueChanged.
+        Protected Overrides Sub WndProc(ByRef m As Message)
+            Dim before As Boolean = Checked
+            MyBase.WndProc(m)
+            If Checked <> before Then OnValueChanged(EventArgs.Empty)
+        End Sub
     End Class
 
     Public Class CheckBox
