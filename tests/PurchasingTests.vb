@@ -13,19 +13,12 @@ Public Class PurchasingTests
         s.Form("Main").OpenPage("APP005")
         s.Click("Main", "APP005Cb2")
         s.SetValue("Main", "APP005DateTimePicker210", Date.Today, "APP005TextBox210", "CG1", "APP005ComboBox210", "钢厂", "APP005ComboBox211", "一厂")
-        Dim t2 = s.Grid("APP005Table2") : Dim g2 As DataGridView = s.Control("Main", "APP005Table2")
+        Dim t2 = s.Grid("APP005Table2")
         For i As Integer = 0 To 1
             s.Click("Main", "APP005Cb7")
-            Dim col As Integer = g2.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index
-            Session.Raise(g2, "OnCellClick", New DataGridViewCellEventArgs(col, i))
-            s.Grid("Table1", "Jcsj12").Source.Position = i
-            Session.Raise(s.Control("Jcsj12", "Table1"), "OnCellDoubleClick", New DataGridViewCellEventArgs(0, i))
+            s.PickProduct("APP005Table2", "Jcsj12", i)
             t2.Current("数量") = {2, 3}(i) : t2.Current("单价") = {100, 50}(i) : t2.Current("金额") = {200, 150}(i)
         Next
-        Assert.False(s.Form("Jcsj12").Opened)
-        Dim menu As ContextMenuStrip = CType(s.Control("Jcsj12", "Table1"), DataGridView).ContextMenuStrip
-        menu.Show(0, 0)
-        Assert.False(menu.Visible)
         Assert.Equal("钢管|B2|根", t2.Current("品名") & "|" & t2.Current("规格") & "|" & t2.Current("单位"))
     End Sub
 

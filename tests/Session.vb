@@ -100,6 +100,21 @@ Public Class Session
         Next
     End Sub
 
+    ''' <summary>Clicks a Main grid's 品名 cell, double-clicks row i of the product list that opens (its right-click
+    ''' menu stays shut); gives the products listed.</summary>
+    Public Function PickProduct(ByVal grid As String, ByVal form As String, ByVal i As Integer) As String
+        Dim g As DataGridView = Control("Main", grid)
+        Raise(g, "OnCellClick", New DataGridViewCellEventArgs(g.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index, 0))
+        Dim list As Foxtable.WinForm.Table = Control(form, "Table1")
+        Dim listed As String = String.Join("|", list.Table.Rows.Select(Function(r) r("产品名称") & r("规格型号")))
+        list.ContextMenuStrip.Show(0, 0)
+        Assert.False(list.ContextMenuStrip.Visible)
+        list.Table.Source.Position = i
+        Raise(list, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, i))
+        Assert.False(Foxtable.Forms(form).Opened)
+        Return listed
+    End Function
+
     ''' <summary>Logs in with the given password and opens Main.</summary>
     Public Sub Login(Optional ByVal password As String = "888")
         SetValue("Login", "TextBox1", "Admin")

@@ -100,14 +100,7 @@ Public Class StockTests
                         s.Click("Main", "APP021Cb9", "APP021Cb7", "APP021Cb9")
                         Assert.Equal({"请填写入库单日期!", "请填写入库单编号!", "请填写入库分厂!", "无效单据,请填写单据明细!", "请检查品名或数量是否有未填写情况!"}, s.Messages)
                         ' J15: the 品名 cell opens Jcsj14; a double-click on a product fills the line.
-                        Dim g As DataGridView = s.Control("Main", "APP021Table2")
-                        Session.Raise(g, "OnCellClick", New DataGridViewCellEventArgs(g.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "品名").Index, 0))
-                        Assert.Equal("螺钉M6|螺钉M8|垫片D1", String.Join("|", s.Grid("Table1", "Jcsj14").Rows.Select(Function(r) r("产品名称") & r("规格型号"))))
-                        Dim menu As ContextMenuStrip = CType(s.Control("Jcsj14", "Table1"), DataGridView).ContextMenuStrip
-                        menu.Show(0, 0)
-                        Assert.False(menu.Visible)
-                        Session.Raise(s.Control("Jcsj14", "Table1"), "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))
-                        Assert.False(s.Form("Jcsj14").Opened)
+                        Assert.Equal("螺钉M6|螺钉M8|垫片D1", s.PickProduct("APP021Table2", "Jcsj14", 0))
                         Assert.Equal("螺钉|M6|个", String.Join("|", {"品名", "规格", "单位"}.Select(Function(c) s.Grid("APP021Table2").Current(c))))
                         s.Grid("APP021Table2").Current("数量") = 10
                         s.Click("Main", "APP021Cb9")
