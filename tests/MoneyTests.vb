@@ -45,10 +45,10 @@ Public Class MoneyTests
             Assert.Equal("N", s.Control("Main", "APP010flag").Value)
             s.Click("Main", "APP010Cb6")
             Assert.Equal({"请填写账户名称!"}, s.Messages)
-            Enter(s, "APP010", "Cb6", "TextBox1", "现金", "NumericComboBox1", 1000, "TextBox2", "出纳")
+            Enter(s, "APP010", "Cb6", "TextBox1", "现金", "NumericComboBox1", 0, "TextBox2", "出纳")
             Assert.True(s.Control("Main", "APP010SplitContainer1").Panel1.Collapsed)
             Dim r As DataRow = s.Query("select * from 资金表").Rows(0)
-            Assert.Equal({"期初建账", "现金", "1000", "1000", "0"}, {r("科目"), r("账户"), r("期初"), r("结余"), r("单据类别")}.Select(Function(v) CStr(v)))
+            Assert.Equal({"期初建账", "现金", "0", "0", "0"}, {r("科目"), r("账户"), r("期初"), r("结余"), r("单据类别")}.Select(Function(v) CStr(v)))
             s.Query("insert into 账户表 (账户名称, 初始余额, 当前余额) values ('银行', 5, 5)")
             s.Click("Main", "APP010Cb2")
             Assert.Equal(2, Grid(s, "APP010Table1").Rows.Count)
@@ -56,7 +56,7 @@ Public Class MoneyTests
             Assert.Contains("open: " & s.Folder & "Reports\账户信息.xls", s.Output.ToString())
             s.Click("Main", "APP010Cb4")
             Assert.Contains("账户列表", s.Messages.Last())
-            Assert.Contains("1	现金	1000	1000	出纳", s.Messages.Last())
+            Assert.Contains("1	现金	0	0	出纳", s.Messages.Last())
             Assert.Contains("当前合计:  2个结算账户.", s.Messages.Last())
         End Sub)
     End Sub
@@ -229,6 +229,10 @@ Public Class MoneyTests
             Assert.Equal({"总计", "张三"}, {0, 1}.Select(Function(i) Cell(s, "APP029Table1", i, "车主")))
             s.Click("Cx_yf", "Button3")
             Assert.Null(s.Control("Cx_yf", "ComboBox2").Value)
+            ' An account with no row in 账户表: the payment is written, no balance changes.
+            s.Click("Main", "APP029Cb2")
+            Enter(s, "APP029", "Cb6", "DateTimePicker1", Date.Today, "ComboBox1", "银行", "ComboBox2", "李四", "NumericComboBox1", 10)
+            Assert.Equal("6|480", s.Scalar("select count(*) || '|' || (select cast(当前余额 as int) from 账户表) from 运费登记"))
         End Sub)
     End Sub
 

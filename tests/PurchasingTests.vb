@@ -72,7 +72,7 @@ Public Class PurchasingTests
             s.Click("Main", "APP004Cb6")
             Assert.Equal("张三", s.Scalar("select 老板 from 客户表 where 客户名称 = '钢厂'"))
             ' 新增 after 修改: the panel no longer writes into the row it showed.
-            Supplier(s, "丙供应商", 300)
+            Supplier(s, "丙供应商", 0)
             Assert.Equal("钢厂:张三|丙供应商:", String.Join("|", s.Query("select 客户名称 || ':' || ifnull(老板, '') from 客户表").Rows.Cast(Of System.Data.DataRow).Select(Function(r) r(0))))
             s.Click("Main", "APP004Cb3")
             Assert.Contains("张三", s.Sheet("供应商资料.xls"))
@@ -86,15 +86,19 @@ Public Class PurchasingTests
         Session.Run(Sub(s)
             s.Login()
             Order(s)
+            ' A line whose product is not in 产品表 changes no stock.
+            s.Click("Main", "APP005Cb7")
+            s.Grid("APP005Table2").Current("品名") = "铁丝" : s.Grid("APP005Table2").Current("数量") = 1
             s.Click("Main", "APP005Cb10")
             Assert.Equal("单据未保存,请先保存单据!", s.Messages.Last())
             Assert.Equal(0L, s.Scalar("select count(*) from 单据主表"))
             s.Click("Main", "APP005Cb9")
-            Assert.Equal(2L, s.Scalar("select count(*) from 单据子表 where 单据编号 = 'CG1' and 单据类型 = '2'"))
+            Assert.Equal(3L, s.Scalar("select count(*) from 单据子表 where 单据编号 = 'CG1' and 单据类型 = '2'"))
             s.Click("Main", "APP005Cb6")
             s.SetValue("Main", "APP005TextBox110", "钢厂")
-            s.Click("Main", "APP005Cb1", "APP005Cb3", "APP005Cb10")
-            Assert.Equal("记账完毕!", s.Messages.Last())
+            ' The opened order saves again under its own number.
+            s.Click("Main", "APP005Cb1", "APP005Cb3", "APP005Cb9", "APP005Cb6", "APP005Cb1", "APP005Cb3", "APP005Cb10")
+            Assert.Equal({"单据未保存,请先保存单据!", "记账完毕!"}, s.Messages)
             Assert.Equal("7|3", String.Join("|", s.Query("select 当前库存 from 产品表 order by _Identify").Rows.Cast(Of System.Data.DataRow).Select(Function(r) r(0))))
             Assert.True(CBool(s.Scalar("select 记账标志 from 单据主表 where 单据编号 = 'CG1'")))
             s.Click("Main", "APP005Cb11")
@@ -121,6 +125,11 @@ Public Class PurchasingTests
             s.Click("Main", "APP005Cb11")
             Assert.Equal("您确定要删除这条单据吗?", s.Messages.Last())
             Assert.Equal("CG2|CG2:钢板", s.Scalar("select (select group_concat(单据编号) from 单据主表) || '|' || (select group_concat(单据编号 || ':' || 品名) from 单据子表)"))
+            ' With no order left in the editor, 增行 adds no line.
+            s.Click("Main", "APP005Cb11")
+            s.SetValue("Main", "APP005DateTimePicker210", Date.Today, "APP005TextBox210", "CG3", "APP005ComboBox210", "钢厂", "APP005ComboBox211", "一厂")
+            s.Click("Main", "APP005Cb7")
+            Assert.Equal(0, s.Grid("APP005Table2").Rows.Count)
                 End Sub)
     End Sub
 
@@ -178,6 +187,11 @@ Public Class PurchasingTests
             Assert.Contains("1200", s.Sheet("付款单据.xls"))
             s.Click("Main", "APP006Cb4")
             Assert.Matches("付款单列表[\s\S]*钢厂[\s\S]*1笔付款业务", s.Messages.Last())
+            ' An account with no row in 账户表: the payment is written, no balance changes.
+            s.Click("Main", "APP006Cb2")
+            s.SetValue("Main", "APP006DateTimePicker1", Date.Today, "APP006ComboBox1", "银行", "APP006ComboBox2", "钢厂", "APP006NumericComboBox1", 100)
+            s.Click("Main", "APP006Cb6")
+            Assert.Equal("2|1800", s.Scalar("select count(*) || '|' || (select cast(当前余额 as int) from 账户表) from 收付款"))
                 End Sub)
     End Sub
 

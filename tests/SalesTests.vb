@@ -11,9 +11,9 @@ Public Class SalesTests
         s.Click("Main", "APP007Cb6")
     End Sub
 
-    Private Shared Sub Receipt(s As Session, ywy As String, site As String, amount As Double)
+    Private Shared Sub Receipt(s As Session, ywy As String, site As String, amount As Double, Optional account As String = "现金")
         s.Click("Main", "APP024Cb2")
-        s.SetValue("Main", "APP024DateTimePicker1", #2026-03-01#, "APP024ComboBox1", "现金", "APP024ComboBox2", ywy, "APP024ComboBox3", site, "APP024NumericComboBox1", amount)
+        s.SetValue("Main", "APP024DateTimePicker1", #2026-03-01#, "APP024ComboBox1", account, "APP024ComboBox2", ywy, "APP024ComboBox3", site, "APP024NumericComboBox1", amount)
         s.Click("Main", "APP024Cb6")
     End Sub
 
@@ -42,7 +42,7 @@ Public Class SalesTests
             s.Click("Jcsj11", "Button1")
             Customer(s, "工地A", "张三", 1000)
             Customer(s, "工地B", "张三", 500)
-            Customer(s, "工地C", "李四", 300)
+            Customer(s, "工地C", "李四", 0)
             Assert.Equal({1000.0, 1500.0}, s.Query("select 一级结余 from 应收应付 where 一级单位 = '张三'").Rows.Cast(Of Data.DataRow).Select(Function(r) CDbl(r(0))))
             s.Click("Main", "APP007Cb1")
             Dim t = s.Grid("APP007Table1")
@@ -60,7 +60,7 @@ Public Class SalesTests
             tree.SelectedNode = tree.Nodes(0)
             Assert.Equal(3, t.Rows.Count)
             s.Click("Main", "APP007Cb3")
-            Assert.Equal("客户名称|客户类型|客户地址|业务员|老板|电话|手机|期初金额|启用|备注|1|工地A|1|张三|1000|False|2|工地B|1|北路1号|张三|500|False|3|工地C|1|李四|300|False", s.Sheet("客户资料.xls"))
+            Assert.Equal("客户名称|客户类型|客户地址|业务员|老板|电话|手机|期初金额|启用|备注|1|工地A|1|张三|1000|False|2|工地B|1|北路1号|张三|500|False|3|工地C|1|李四|0|False", s.Sheet("客户资料.xls"))
             s.Click("Main", "APP007Cb4")
             Assert.Contains("北路1号", s.Messages.Last())
         End Sub)
@@ -98,8 +98,21 @@ Public Class SalesTests
             s.Login()
             s.Form("Main").OpenPage("APP007")
             Customer(s, "工地A", "张三", 1000)
+            ' With no slip left in the editor, 增行 adds no line.
+            s.Form("Main").OpenPage("APP009")
+            s.Reply = DialogResult.Yes
+            s.Click("Main", "APP009Cb2", "APP009Cb11")
+            s.SetValue("Main", "APP009DateTimePicker210", #2026-03-01#, "APP009TextBox210", "S0", "APP009ComboBox210", "张三", "APP009ComboBox211", "工地A", "APP009ComboBox212", "一厂")
+            s.Click("Main", "APP009Cb7")
+            Assert.Null(s.Grid("APP009Table2").Current)
+            s.Click("Main", "APP009Cb6")
             Slip(s)
-            s.Click("Main", "APP009Cb10")
+            ' A line whose product is not in 产品表 changes no stock.
+            s.Click("Main", "APP009Cb7")
+            s.Grid("APP009Table2").Current("品名") = "砂石" : s.Grid("APP009Table2").Current("数量") = 1
+            s.Click("Main", "APP009Cb9", "APP009Cb6")
+            s.Grid("APP009Table1").Source.Position = 0
+            s.Click("Main", "APP009Cb3", "APP009Cb10")
             Assert.Equal("记账完毕!", s.Messages.Last())
             Assert.Equal(8.0, s.Scalar("select 当前库存 from 产品表"))
             Dim r = s.Query("select 期初, 贷方, 结余, 一级结余 from 应收应付 where 科目 = '销售应收'").Rows(0)
@@ -196,6 +209,9 @@ Public Class SalesTests
             Assert.Equal("日期|单据类型|账户|一级单位|二级单位|金额|备注|1|总计|400|2|03/01/2026|3|现金|张三|100|3|03/01/2026|3|现金|张三|工地A|300", s.Sheet("收款单据.xls"))
             s.Click("Main", "APP024Cb4")
             Assert.Contains("300", s.Messages.Last())
+            ' An account with no row in 账户表: the receipt is written, no balance changes.
+            Receipt(s, "张三", Nothing, 50, "银行")
+            Assert.Equal("3|400", s.Scalar("select count(*) || '|' || (select cast(当前余额 as int) from 账户表) from 收付款"))
         End Sub)
     End Sub
 

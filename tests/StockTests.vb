@@ -77,7 +77,7 @@ Public Class StockTests
                         s.Click("Main", "APP020Cb2")
                         Assert.Equal("N", s.Control("Main", "APP020flag").Value)
                         Assert.Null(s.Control("Main", "APP020TextBox1").Value)
-                        s.SetValue("Main", "APP020TextBox1", "垫圈", "APP020TextBox2", "W1", "APP020ComboBox1", "半成品", "APP020TextBox3", "个", "APP020NumericComboBox2", 4)
+                        s.SetValue("Main", "APP020TextBox1", "垫圈", "APP020TextBox2", "W1", "APP020ComboBox1", "半成品", "APP020TextBox3", "个", "APP020NumericComboBox2", 0)
                         s.Click("Main", "APP020Cb6", "APP020Cb3")
                         Assert.Equal("螺钉M6,螺钉M10,垫片D1,垫圈W1", s.Scalar("select group_concat(产品名称 || 规格型号) from 产品表"))
                         Assert.Contains("open: " & s.Folder & "Reports\产品资料.xls", s.Output.ToString())
@@ -114,6 +114,10 @@ Public Class StockTests
                         s.Grid("APP021Table1").Source.Position = 0
                         s.Click("Main", "APP021Cb3")
                         Assert.Equal("螺钉", s.Grid("APP021Table2").Rows.Single()("品名"))
+                        ' The opened receipt saves again under its own number.
+                        s.Grid("APP021Table2").Current("数量") = 12
+                        s.Click("Main", "APP021Cb9")
+                        Assert.Equal(12L, s.Scalar("select cast(数量 as int) from 单据子表"))
                         s.Click("Main", "APP021Cb6", "APP021Cb4", "APP021Cb5")
                         Assert.Contains("open: " & s.Folder & "Reports\入库单据.xls", s.Output.ToString())
                         Assert.Contains("R1" & vbTab & "一厂", s.Messages.Last())
@@ -125,8 +129,16 @@ Public Class StockTests
     Public Sub ReceiptPostRaisesStockOnlyAndLocksIt()
         Session.Run(Sub(s)
                         s.Login() : Prepare(s)
-                        s.Click("Main", "APP021Cb2")
+                        ' With no receipt left in the editor, 增行 adds no line.
+                        s.Reply = DialogResult.Yes
+                        s.Click("Main", "APP021Cb2", "APP021Cb11")
+                        s.SetValue("Main", "APP021DateTimePicker210", #12/1/2026#, "APP021TextBox210", "R0", "APP021ComboBox210", "一厂")
+                        s.Click("Main", "APP021Cb7")
+                        Assert.Null(s.Grid("APP021Table2").Current)
+                        s.Click("Main", "APP021Cb6", "APP021Cb2")
                         Receipt(s, "R1", "M8", 7)
+                        ' A spec that is in no product changes no stock.
+                        Receipt(s, "R1", "M9", 1)
                         s.Click("Main", "APP021Cb10")
                         Assert.Equal("单据未保存,请先保存单据!", s.Messages.Last())
                         s.Click("Main", "APP021Cb9", "APP021Cb6")
@@ -139,7 +151,7 @@ Public Class StockTests
                         Assert.False(s.Control("Main", "APP021Cb9").Enabled Or s.Control("Main", "APP021Cb10").Enabled)
                         s.Click("Main", "APP021Cb11")
                         Assert.Equal("单据已记账,无法删除!", s.Messages.Last())
-                        Assert.Equal(1L, s.Scalar("select count(*) from 单据子表"))
+                        Assert.Equal(2L, s.Scalar("select count(*) from 单据子表"))
                         ' A product saved after the post keeps the stock that the post wrote.
                         s.Form("Main").OpenPage("APP020")
                         s.Grid("APP020Table1").Source.Position = 1

@@ -88,39 +88,39 @@ Public Class SystemTests
                         For Each f In {("Button1", "Jcsj2", "FCSJ"), ("Button2", "Jcsj4", "FYLX"), ("Button4", "Jcsj8", "SRLX")}
                             s.Click("Xtxx", f.Item1)
                             For i As Integer = 1 To 2
-                                s.SetValue(f.Item2, "TextBox1", "新项")
+                                s.SetValue(f.Item2, "TextBox1", "Joe's")
                                 s.Click(f.Item2, "Button1")
                             Next
                             Assert.Equal("该项目已经存在!", Tsxx(s))
                             s.Click("Tsxx", "Button1")
-                            Assert.Equal(1, CInt(s.Scalar("select count(*) from 配置表 where 项目 = ? and 值 = '新项'", f.Item3)))
-                            Assert.Equal(1, Items(s, f.Item2).Where(Function(x) x = "新项").Count())
+                            Assert.Equal(1, CInt(s.Scalar("select count(*) from 配置表 where 项目 = ? and 值 = ?", f.Item3, "Joe's")))
+                            Assert.Equal(1, Items(s, f.Item2).Where(Function(x) x = "Joe's").Count())
                             s.Click(f.Item2, "Button2")
-                            Assert.DoesNotContain("新项", Items(s, f.Item2))
-                            Assert.Equal(0, CInt(s.Scalar("select count(*) from 配置表 where 值 = '新项'")))
+                            Assert.DoesNotContain("Joe's", Items(s, f.Item2))
+                            Assert.Equal(0, CInt(s.Scalar("select count(*) from 配置表 where 值 = ?", "Joe's")))
                         Next
                         ' Jcsj9 from APP020, Jcsj11 from APP007: both rebuild Main's trees.
                         s.Form("Main").OpenPage("APP020")
                         s.Click("Main", "APP020Cb8")
                         s.SetValue("Jcsj9", "TextBox1", "钢材") : s.Click("Jcsj9", "Button1")
-                        s.SetValue("Jcsj9", "TextBox1", "木材") : s.Click("Jcsj9", "Button1")
-                        Assert.Equal({"钢材", "木材"}, Tree(s, "APP020TreeView1"))
+                        s.SetValue("Jcsj9", "TextBox1", "Bob's") : s.Click("Jcsj9", "Button1")
+                        Assert.Equal({"钢材", "Bob's"}, Tree(s, "APP020TreeView1"))
                         s.Click("Main", "APP020Cb2")
                         s.SetValue("Main", "APP020TextBox1", "角钢", "APP020TextBox2", "L5", "APP020ComboBox1", "钢材", "APP020TextBox3", "根", "APP020NumericComboBox2", 3)
                         s.Click("Main", "APP020Cb6")
                         s.Control("Jcsj9", "ListBox1").SelectedItem = "钢材"
                         s.Click("Jcsj9", "Button2")
                         Assert.Equal("此类别已有商品,不能删除!", Tsxx(s))
-                        s.Control("Jcsj9", "ListBox1").SelectedItem = "木材"
+                        s.Control("Jcsj9", "ListBox1").SelectedItem = "Bob's"
                         s.Click("Jcsj9", "Button2")
                         Assert.Equal({"钢材"}, Tree(s, "APP020TreeView1"))
                         Assert.Equal(1, CInt(s.Scalar("select count(*) from 配置表 where 项目 = 'HPLB'")))
                         s.Form("Main").OpenPage("APP007")
                         s.Click("Main", "APP007Cb5")
-                        s.SetValue("Jcsj11", "TextBox1", "张三") : s.Click("Jcsj11", "Button1")
-                        Assert.Contains("张三", Tree(s, "APP007TreeView1"))
+                        s.SetValue("Jcsj11", "TextBox1", "O'Neil") : s.Click("Jcsj11", "Button1")
+                        Assert.Contains("O'Neil", Tree(s, "APP007TreeView1"))
                         s.Click("Jcsj11", "Button2")
-                        Assert.DoesNotContain("张三", Tree(s, "APP007TreeView1"))
+                        Assert.DoesNotContain("O'Neil", Tree(s, "APP007TreeView1"))
                         Assert.Equal(0, CInt(s.Scalar("select count(*) from 配置表 where 项目 = 'Ywry'")))
                     End Sub)
     End Sub

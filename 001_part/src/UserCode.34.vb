@@ -7,7 +7,7 @@ Partial Public Module UserCode
       Dim Message As String = e.Form.Controls("TextBox1").text
       If Message <> "" Then
          ' The typed value is added under FYLX only if that exact pair is not already stored.
-         Dim r As DataRow = Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'FYLX' and 值 = '" & Message & "'")
+         Dim r As DataRow = Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'FYLX' and 值 = '" & Replace(Message, "'", "''") & "'")
          If r Is Nothing Then
             Dim r1 As DataRow = Foxtable.GlobalProperties.DataTables("配置表").AddNew
             r1("项目") = "FYLX"

@@ -8,7 +8,7 @@ Partial Public Module UserCode
         Dim Message As String = e.Form.Controls("TextBox1").text
         If Message <> "" Then
             ' An FCSJ value is saved only when that exact pair is not already stored.
-            Dim r As DataRow = Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'FCSJ' and 值 = '" & Message & "'")
+            Dim r As DataRow = Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'FCSJ' and 值 = '" & Replace(Message, "'", "''") & "'")
             If r Is Nothing Then
                 Dim r1 As DataRow = Foxtable.GlobalProperties.DataTables("配置表").AddNew
                 r1("项目") = "FCSJ"

@@ -6,7 +6,7 @@ Partial Public Module UserCode
       Dim Message As String = e.Form.Controls("ListBox1").Selecteditem
 
       ' The deletion is saved to the database before the list and tree change.
-      Foxtable.GlobalProperties.DataTables("配置表").DeleteFor("项目 = 'Ywry' and 值 = '" & Message & "'")
+      Foxtable.GlobalProperties.DataTables("配置表").DeleteFor("项目 = 'Ywry' and 值 = '" & Replace(Message, "'", "''") & "'")
       Foxtable.GlobalProperties.DataTables("配置表").Save()
       e.Form.Controls("ListBox1").items.remove(Message)
 

@@ -6,7 +6,7 @@ Partial Public Module UserCode
         Dim Message As String = e.Form.Controls("ListBox1").Selecteditem
         ' No selection gives Nothing, which equals "" in VB, so nothing is deleted.
         If Message <> "" Then
-            Foxtable.GlobalProperties.DataTables("配置表").DeleteFor("项目 ='FYLX' and 值 = '" & Message & "'")
+            Foxtable.GlobalProperties.DataTables("配置表").DeleteFor("项目 ='FYLX' and 值 = '" & Replace(Message, "'", "''") & "'")
             Foxtable.GlobalProperties.DataTables("配置表").Save()
             e.Form.Controls("ListBox1").items.remove(Message)
 

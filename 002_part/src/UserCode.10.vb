@@ -208,7 +208,7 @@ Partial Public Module UserCode
         rtText.Style.Spacing.Top = 4
         rtText.Style.Spacing.Right = 50
         rtText.Style.Font = Table1.Font
-        rtText.Style.TextAlignHorz = AlignHorzEnum.Near
+        rtText.Style.TextAlignHorz = AlignHorzEnum.Left
         rtText.Text = "制单:"
         pd.Body.Children.Add(rtText)
 
@@ -219,8 +219,8 @@ Partial Public Module UserCode
         footer.Cells(0, 0).Text = "打印日期:" & Date.Now
         ' [PageNo] and [PageCount] are filled in by C1Preview when the pages are rendered.
         footer.Cells(0, 1).Text = "第[PageNo]页,共[PageCount]页"
-        footer.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Near
-        footer.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Far
+        footer.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Left
+        footer.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Right
         footer.Style.Borders.Top = New C1.C1Preview.LineDef()
         footer.CellStyle.Spacing.Bottom = 0.5
         footer.Style.FontSize = 8
@@ -287,6 +287,7 @@ Partial Public Module UserCode
 
 
         '等你新增详细的时候自动获取主表数据
+        If Table1.Current Is Nothing Then Return Nothing
         Dim Row1 As Row = Table2.AddNew()
         ' Each new line takes its receipt number from the open header.
         Row1.Item("单据编号") = Table1.Current.Item("单据编号")

@@ -41,7 +41,9 @@ Partial Module UserCode
         cmd.ConnectionName = "erp"
         ' Single quotes are doubled so a slip number containing ' stays inside the string literal.
         ' Only slip type '1' is counted, so the same number under another type is not rejected.
-        cmd.CommandText = "select count(*) from {单据主表} where 单据编号 = '" & Replace(form.Controls(Vars.Var("Pcode") & "TextBox210").value & "", "'", "''") & "'" & " And 单据类型 = '1'"
+        ' The slip itself is left out, so an opened slip saves again.
+        cmd.CommandText = "select count(*) from {单据主表} where 单据编号 = '" & Replace(form.Controls(Vars.Var("Pcode") & "TextBox210").value & "", "'", "''") & "'" & " And 单据类型 = '1' And _Identify <> ?"
+        cmd.Parameters.Add("@_Identify", Val(Table0.Current("_Identify") & ""))
         Dim number As Integer = cmd.ExecuteScalar()
 
         ' This only sees slips already saved. Nothing has been written yet when it returns.

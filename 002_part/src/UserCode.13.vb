@@ -45,11 +45,9 @@ Partial Public Module UserCode
         con.Parameters.Add("@金额", Rw("金额"))
         con.Parameters.Add("@账户", Rw("账户"))
         ' The ? placeholders are filled in the order the parameters were added, so the amount must
-        ' come before the account name. The update repeats until a row is affected, so an account
-        ' name with no row in 账户表 keeps it looping.
-        Do
-            con.CommandText = "update {账户表} set 当前余额 = 当前余额 + ? where 账户名称 = ?" '更新相应账户的当前余额
-        Loop Until con.ExecuteNonQuery > 0
+        ' come before the account name. An account name with no row in 账户表 changes nothing.
+        con.CommandText = "update {账户表} set 当前余额 = 当前余额 + ? where 账户名称 = ?" '更新相应账户的当前余额
+        con.ExecuteNonQuery()
 
         Dim zje1, jje1, yje As Double
         jje1 = Rw("金额")

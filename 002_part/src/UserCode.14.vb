@@ -33,7 +33,7 @@ Partial Public Module UserCode
 			Rt = New C1.C1Preview.RenderText
 			Rt.Text = "分厂: " & Pf.Controls(Vars.Var("Pcode") & "Combobox110").value
 			Rt.Style.Font = New Font("微软雅黑", 10, FontStyle.Bold)
-			Rt.Style.TextAlignHorz = AlignHorzEnum.Near
+			Rt.Style.TextAlignHorz = AlignHorzEnum.Left
 			P.Body.Children.Add(Rt)
 		End If
 		Rt39.Style.GridLines.All = New C1.C1Preview.LineDef(0.3, Color.LightGray)
@@ -88,7 +88,7 @@ Partial Public Module UserCode
 			Rt.Style.Spacing.Top = 4
 			Rt.Style.Spacing.Right = 50
 			Rt.Style.Font = Grid.Font
-			Rt.Style.TextAlignHorz = AlignHorzEnum.Near
+			Rt.Style.TextAlignHorz = AlignHorzEnum.Left
 			Rt.Text = "查询期间: " & Pf.Controls(Vars.Var("Pcode") & "DateTimePicker110").value & " 至 " & Pf.Controls(Vars.Var("Pcode") & "DateTimePicker111").value
 			P.Body.Children.Add(Rt)
 		End If
@@ -96,8 +96,8 @@ Partial Public Module UserCode
 		Rt1.Cells(0, 0).Text = "打印日期:" & Date.Now
 		' [PageNo] and [PageCount] are filled in by the print engine when the pages are rendered.
 		Rt1.Cells(0, 1).Text = "第[PageNo]页,共[PageCount]页"
-		Rt1.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Near
-		Rt1.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Far
+		Rt1.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Left
+		Rt1.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Right
 		Rt1.Style.Borders.Top = New C1.C1Preview.LineDef
 		Rt1.CellStyle.Spacing.Bottom = 0.5
 		Rt1.Style.FontSize = 8
@@ -245,14 +245,14 @@ Partial Public Module UserCode
 		Rt.Style.Spacing.Top = 4
 		Rt.Style.Spacing.Right = 50
 		Rt.Style.Font = Grid.Font
-		Rt.Style.TextAlignHorz = AlignHorzEnum.Near
+		Rt.Style.TextAlignHorz = AlignHorzEnum.Left
 		Rt.Text = "制单:"
 		P.Body.Children.Add(Rt)
 		Dim Rt1 As New C1.C1Preview.RenderTable
 		Rt1.Cells(0, 0).Text = "打印日期:" & Date.Now
 		Rt1.Cells(0, 1).Text = "第[PageNo]页,共[PageCount]页"
-		Rt1.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Near
-		Rt1.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Far
+		Rt1.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Left
+		Rt1.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Right
 		Rt1.Style.Borders.Top = New C1.C1Preview.LineDef
 		Rt1.CellStyle.Spacing.Bottom = 0.5
 		Rt1.Style.FontSize = 8

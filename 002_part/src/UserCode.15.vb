@@ -166,10 +166,9 @@ Partial Public Module UserCode
                 Loop Until cmd.ExecuteNonQuery > 0
 
                 ' The account's current balance drops by the same amount, so both balances reflect
-                ' the payment.
-                Do
-                    cmd.CommandText = "update {账户表} set 当前余额 = 当前余额 - " & df & " where 账户名称 = '" & SqlText(.Controls(Var("Pcode") & "ComboBox1").value) & "'"
-                Loop Until cmd.ExecuteNonQuery > 0
+                ' the payment. An account name with no row in 账户表 changes nothing.
+                cmd.CommandText = "update {账户表} set 当前余额 = 当前余额 - " & df & " where 账户名称 = '" & SqlText(.Controls(Var("Pcode") & "ComboBox1").value) & "'"
+                cmd.ExecuteNonQuery()
             End If
             ' Closes the entry panel first, then reloads the payable list so the new balances
             ' show.

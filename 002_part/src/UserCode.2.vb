@@ -24,11 +24,10 @@ Partial Public Module UserCode
         Sc = New Foxtable.SQLCommand
         Sc.ConnectionName = "erp"
         For Each Row As Foxtable.Row In Table2.Rows
-            Do
-                ' Repeats the update until at least one product row with this name and spec
-                ' changes, so stock advances only once a matching product row exists.
-                Sc.CommandText = "update {产品表} set [当前库存] = [当前库存] + " & Row("数量") & " where 产品名称 = '" & Replace(Row("品名") & "", "'", "''") & "' And 规格型号 = '" & Replace(Row("规格") & "", "'", "''") & "'"
-            Loop While Sc.ExecuteNonQuery <= 0
+            ' Raises the stock of the product rows with this name and spec; a line whose product
+            ' is not in 产品表 changes nothing.
+            Sc.CommandText = "update {产品表} set [当前库存] = [当前库存] + " & Row("数量") & " where 产品名称 = '" & Replace(Row("品名") & "", "'", "''") & "' And 规格型号 = '" & Replace(Row("规格") & "", "'", "''") & "'"
+            Sc.ExecuteNonQuery()
         Next
         ' The payable for this posting is the sum of the detail amounts, e.g. two rows of 100 and
         ' 250 give 350.

@@ -52,6 +52,7 @@ Partial Public Module UserCode
 
         ' Needs a current row in Table1. The new detail line takes that row's document number,
         ' which links it to its header.
+        If Table1.Current Is Nothing Then Return Nothing
         Dim newrow As Row = Table2.AddNew
         ' The detail line is tagged with document type '2', the same type the duplicate check in
         ' the save button counts.
@@ -120,8 +121,9 @@ Partial Public Module UserCode
         Cmd.ConnectionName = "erp"
         ' Single quotes in the typed number are doubled so the value stays inside the SQL string
         ' literal. Only rows of type '2' are counted, so the same number under another document
-        ' type is not a duplicate.
-        Cmd.CommandText = "select count(*) from {单据主表} where 单据编号 = '" & Replace(form.Controls(Vars("Pcode") & "TextBox210").value, "'", "''") & "' And 单据类型 = '2'"
+        ' type is not a duplicate. The order itself is left out, so an opened order saves again.
+        Cmd.CommandText = "select count(*) from {单据主表} where 单据编号 = '" & Replace(form.Controls(Vars("Pcode") & "TextBox210").value, "'", "''") & "' And 单据类型 = '2' And _Identify <> ?"
+        Cmd.Parameters.Add("@_Identify", Val(Table1.Current("_Identify") & ""))
         Dim len As Integer = Cmd.ExecuteScalar
         If len > 0 Then
             MessageBox.Show("采购单编号重复,请仔细核对!")

@@ -50,14 +50,9 @@ Partial Public Module UserCode
         '更新账户表当前余额
         Dim sql = New Foxtable.SQLCommand()
         sql.ConnectionName = "erp"
-        Do
-            ' The loop ends only once a row is updated, so the account name must match a row in
-            ' 账户表.
-            sql.CommandText = "update {账户表} set 当前余额 = 当前余额 - " & r("金额") & " where 账户名称 = '" & Replace(r("账户") & "", "'", "''") & "'"
-            If sql.ExecuteNonQuery > 0 Then
-                Exit Do
-            End If
-        Loop
+        ' An account name with no row in 账户表 changes nothing.
+        sql.CommandText = "update {账户表} set 当前余额 = 当前余额 - " & r("金额") & " where 账户名称 = '" & Replace(r("账户") & "", "'", "''") & "'"
+        sql.ExecuteNonQuery()
 
         '保存到应收应付表
         Dim out As Double = r("金额"), ncce As Double
@@ -252,7 +247,7 @@ Partial Public Module UserCode
         text2.Style.Spacing.Top = 4
         text2.Style.Spacing.Right = 50
         text2.Style.Font = Tb.Font
-        text2.Style.TextAlignHorz = AlignHorzEnum.Near
+        text2.Style.TextAlignHorz = AlignHorzEnum.Left
         text2.Text = "制单:"
         Rpt.Body.Children.Add(text2)
 
@@ -260,8 +255,8 @@ Partial Public Module UserCode
         t.Cells(0, 0).Text = "打印日期:" & Now
         ' C1Preview fills in [PageNo] and [PageCount] when the page is drawn.
         t.Cells(0, 1).Text = "第[PageNo]页,共[PageCount]页"
-        t.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Near
-        t.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Far
+        t.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Left
+        t.Cols(1).Style.TextAlignHorz = AlignHorzEnum.Right
         t.Style.Borders.Top = New LineDef
         t.CellStyle.Spacing.Bottom = 0.5
         t.Style.FontSize = 8
@@ -287,7 +282,7 @@ Partial Public Module UserCode
         Dim s = "TextBox1,ComboBox1,NumericComboBox1", s2 = "客户名称,业务员,工地期初欠款"
         Dim ss() As String = s.Split(","), ss2() As String = s2.Split(",")
         For i As Integer = 0 To ss.Length - 1
-            If f.Controls(Var("Pcode") & ss(i)).value = Nothing Then
+            If f.Controls(Var("Pcode") & ss(i)).value Is Nothing Then
                 MessageBox.Show("请填写" & ss2(i) & "!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 f.Controls(Var("Pcode") & ss(i)).Select()
                 Return Nothing

@@ -98,11 +98,10 @@ Partial Public Module UserCode
 			Dim cmd As New SQLCommand
 			cmd.ConnectionName = "erp"
 			For Each row As Row In mdt.Rows
-				Do
-					' Each detail row lowers stock of the product matching both name and spec; the
-					' statement repeats until at least one row is affected.
-					cmd.CommandText = "update {产品表} set [当前库存] = [当前库存] - " & row("数量") & " where 产品名称 = '" & Replace(row("品名") & "", "'", "''") & "' And 规格型号 = '" & Replace(row("规格") & "", "'", "''") & "'"
-				Loop Until cmd.ExecuteNonQuery > 0
+				' Each detail row lowers stock of the product matching both name and spec; a row
+				' whose product is not in 产品表 changes nothing.
+				cmd.CommandText = "update {产品表} set [当前库存] = [当前库存] - " & row("数量") & " where 产品名称 = '" & Replace(row("品名") & "", "'", "''") & "' And 规格型号 = '" & Replace(row("规格") & "", "'", "''") & "'"
+				cmd.ExecuteNonQuery()
 			Next '增减当前库存
 			
 			Dim x As Double = mdt.DataTable.Compute("sum(金额)") '销售总金额

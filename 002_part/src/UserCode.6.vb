@@ -66,6 +66,7 @@ Partial Module UserCode
 
         ' The new line takes the order number of the current header row and is marked as type 3, a
         ' sales shipment.
+        If D.Current Is Nothing Then Return Nothing
         R = DT.AddNew
         R("单据编号") = D.Current("单据编号")
         R("单据类型") = "3"

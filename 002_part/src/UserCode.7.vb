@@ -51,7 +51,7 @@ Partial Public Module UserCode
         For index As Integer = 0 To Controllist.Length - 1
             ' Checks stop at the first blank control, which is then focused, so nothing is saved
             ' until all three are filled.
-            If Forms("Main").Controls(Vars("Pcode") & Controllist(index)).value = Nothing Then
+            If Forms("Main").Controls(Vars("Pcode") & Controllist(index)).value Is Nothing Then
                 MessageBox.Show("请填写" & namelist1(index) & "!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Forms("Main").Controls(Vars("Pcode") & Controllist(index)).Select()
                 Return Nothing

@@ -196,7 +196,7 @@ Partial Public Module UserCode
         Dim ArrItemName() As String = str2.Split(",")
         Dim i As Integer
         For i = 0 To ArrControlName.Length - 1
-            If Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).value = Nothing Then
+            If Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).value Is Nothing Then
                 Windows.Forms.MessageBox.Show("请填写" & ArrItemName(i) & "!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Main.Controls(GlobalProperties.Vars.Var("Pcode") & ArrControlName(i)).Select()
                 Return Nothing
@@ -373,17 +373,14 @@ Partial Public Module UserCode
         s.ConnectionName = "erp"
 
         For Each r As Row In Table2.Rows
-            While True
-                s.CommandText = "update {产品表} set [当前库存] = [当前库存] + ? where 产品名称 = ? And 规格型号 = ?"
-                s.Parameters.Clear()
-                s.Parameters.Add("@数量", r("数量"))
-                s.Parameters.Add("@品名", Convert.ToString(r("品名")))
-                s.Parameters.Add("@规格", Convert.ToString(r("规格")))
-                ' Each detail row adds its quantity to every product whose name and spec both
-                ' match, and the loop repeats the update until it reports at least one affected
-                ' row.
-                If s.ExecuteNonQuery > 0 Then Exit While '当前影响行数>0则说明已经成功将更改保存到数据库,否则循环继续执行,直到执行成功
-            End While
+            s.CommandText = "update {产品表} set [当前库存] = [当前库存] + ? where 产品名称 = ? And 规格型号 = ?"
+            s.Parameters.Clear()
+            s.Parameters.Add("@数量", r("数量"))
+            s.Parameters.Add("@品名", Convert.ToString(r("品名")))
+            s.Parameters.Add("@规格", Convert.ToString(r("规格")))
+            ' Each detail row adds its quantity to every product whose name and spec both
+            ' match; a row that matches no product changes nothing.
+            s.ExecuteNonQuery()
         Next
         ' The posted flag is set only after every detail row's update has run.
         Table1.Current.Item("记账标志") = True

@@ -226,7 +226,7 @@ Partial Public Module UserCode
             MessageBox.Show("请填写供应商名称!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
             frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "TextBox1").Select()
             Exit Function
-        ElseIf frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "NumericComboBox1").value = Nothing Then
+        ElseIf frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "NumericComboBox1").value Is Nothing Then
             MessageBox.Show("请填写期初金额!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
             frm.Controls(Foxtable.GlobalProperties.Vars.Var("Pcode") & "NumericComboBox1").Select()
             Exit Function

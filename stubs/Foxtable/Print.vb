@@ -7,8 +7,6 @@ Namespace C1.C1Preview
         Left
         Center
         Right
-        Near = Left
-        Far = Right
     End Enum
 
     Public Enum TableHeaderEnum
