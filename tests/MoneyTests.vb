@@ -1,4 +1,4 @@
-''' <summary>J13 (Cx_yf), J14, J30–J34: accounts, cash ledger, profit, vehicles, freight.</summary>
+''' <summary>Accounts, cash ledger and its drop-down lists, profit, vehicles, freight and the Cx_yf query.</summary>
 Public Class MoneyTests
     Private Shared Sub Enter(ByVal s As Session, ByVal prefix As String, ByVal button As String, ByVal ParamArray pairs() As Object)
         For i As Integer = 0 To pairs.Length - 1 Step 2
@@ -36,7 +36,7 @@ Public Class MoneyTests
     End Function
 
     <Fact>
-    Public Sub J30_AccountSavedWithOpeningRow_ReloadExportPrint()
+    Public Sub AccountSavedWithOpeningRow_ReloadExportPrint()
         Session.Run(Sub(s)
             s.Login()
             s.Form("Main").OpenPage("APP010")
@@ -62,7 +62,7 @@ Public Class MoneyTests
     End Sub
 
     <Fact>
-    Public Sub J14_DropDownListsFillAndPutTheItemIntoTheBox()
+    Public Sub DropDownListsFillAndPutTheItemIntoTheBox()
         Session.Run(Sub(s)
             s.Login()
             AddItem(s, "Jcsj8", "利息") : AddItem(s, "Jcsj4", "房租") : AddItem(s, "Jcsj4", "电费") : AddItem(s, "Jcsj2", "一厂")
@@ -82,7 +82,7 @@ Public Class MoneyTests
     End Sub
 
     <Fact>
-    Public Sub J31_CashLedgerEntryMovesBalance_QueryExportPrintReset()
+    Public Sub CashLedgerEntryMovesBalance_QueryExportPrintReset()
         Session.Run(Sub(s)
             s.Login()
             AddItem(s, "Jcsj8", "利息") : AddItem(s, "Jcsj4", "房租") : AddItem(s, "Jcsj2", "一厂")
@@ -130,7 +130,7 @@ Public Class MoneyTests
     End Sub
 
     <Fact>
-    Public Sub J32_ProfitPerBranchWithTotalRow_ExportPrint()
+    Public Sub ProfitPerBranchWithTotalRow_ExportPrint()
         Session.Run(Sub(s)
             s.Login()
             ProfitData(s)
@@ -148,7 +148,7 @@ Public Class MoneyTests
     End Sub
 
     <Fact>
-    Public Sub J32_ProfitRules_BranchFilterHasNoTotalRow_NoFilterLeavesGrid_DatesBound()
+    Public Sub ProfitRules_BranchFilterHasNoTotalRow_NoFilterLeavesGrid_DatesBound()
         Session.Run(Sub(s)
             s.Login()
             ProfitData(s)
@@ -170,7 +170,7 @@ Public Class MoneyTests
     End Sub
 
     <Fact>
-    Public Sub J33_VehicleAddFilterDeleteExportPrint()
+    Public Sub VehicleAddFilterDeleteExportPrint()
         Session.Run(Sub(s)
             s.Login()
             s.Form("Main").OpenPage("APP028")
@@ -193,7 +193,7 @@ Public Class MoneyTests
     End Sub
 
     <Fact>
-    Public Sub J34_FreightChargesAndPayments_RunningBalancePerOwner_Refusals_CxYf()
+    Public Sub FreightChargesAndPayments_RunningBalancePerOwner_Refusals_CxYf()
         Session.Run(Sub(s)
             s.Login()
             AddAccount(s, "现金", 1000)
@@ -237,7 +237,7 @@ Public Class MoneyTests
     End Sub
 
     <Fact>
-    Public Sub J13_CxYfPickListsRefillOnEnter()
+    Public Sub CxYfPickListsRefillOnEnter()
         Session.Run(Sub(s)
             s.Login()
             AddItem(s, "Jcsj2", "一厂") : AddItem(s, "Jcsj2", "二厂")

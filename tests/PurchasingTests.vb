@@ -1,4 +1,4 @@
-''' <summary>J13, J15–J21: the to-do list and purchasing.</summary>
+''' <summary>The to-do list and purchasing: suppliers, orders, payments, payables, purchase ledger.</summary>
 Public Class PurchasingTests
     Private Shared Sub Supplier(ByVal s As Session, ByVal name As String, ByVal opening As Double)
         s.Form("Main").OpenPage("APP004")

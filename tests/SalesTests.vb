@@ -1,4 +1,4 @@
-''' <summary>Sales: J13, J15, J22–J26.</summary>
+''' <summary>Sales: customers, sales slips, pick lists, receipts, receivables, sales ledger.</summary>
 Public Class SalesTests
     ''' <summary>The rows a grid shows, total rows included.</summary>
     Private Shared Function Shown(s As Session, name As String) As List(Of DataRowView)
@@ -32,7 +32,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J22CustomersAddEditTreeExportPrint()
+    Public Sub CustomersAddEditTreeExportPrint()
         Session.Run(Sub(s)
             s.Login()
             s.Form("Main").OpenPage("APP007")
@@ -67,7 +67,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J23SalesSlipSaveRefusals()
+    Public Sub SalesSlipSaveRefusals()
         Session.Run(Sub(s)
             s.Login()
             s.Form("Main").OpenPage("APP009")
@@ -93,7 +93,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J23SalesSlipPostLowersStockWritesReceivableRefusesDelete()
+    Public Sub SalesSlipPostLowersStockWritesReceivableRefusesDelete()
         Session.Run(Sub(s)
             s.Login()
             s.Form("Main").OpenPage("APP007")
@@ -127,7 +127,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J13J15PickListsAndProductDropDown()
+    Public Sub PickListsAndProductDropDown()
         Session.Run(Sub(s)
             s.Login()
             For Each f In {"Jcsj2", "Jcsj11"}
@@ -154,7 +154,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J23CxXsdTotalsTheSlipsLinesAndOpensAChosenSlip()
+    Public Sub CxXsdTotalsTheSlipsLinesAndOpensAChosenSlip()
         Session.Run(Sub(s)
             s.Login()
             s.Form("Main").OpenPage("APP009")
@@ -185,7 +185,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J24ReceiptsWithAndWithoutSite()
+    Public Sub ReceiptsWithAndWithoutSite()
         Session.Run(Sub(s)
             s.Login()
             s.Query("insert into 账户表 (账户名称,初始余额,当前余额) values ('现金',0,0)")
@@ -216,7 +216,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J25ReceivablesPerSalespersonAndLines()
+    Public Sub ReceivablesPerSalespersonAndLines()
         Session.Run(Sub(s)
             s.Login()
             s.Form("Main").OpenPage("APP007")
@@ -240,7 +240,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub J26SalesLedgerLinesAndGrouped()
+    Public Sub SalesLedgerLinesAndGrouped()
         Session.Run(Sub(s)
             s.Login()
             Slip(s)

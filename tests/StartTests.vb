@@ -1,4 +1,4 @@
-''' <summary>J1 start and J2 login.</summary>
+''' <summary>Start-up, connection and login.</summary>
 Public Class StartTests
     <Fact>
     Public Sub StartConnectsAndOpensLogin()

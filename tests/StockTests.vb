@@ -1,4 +1,4 @@
-''' <summary>J13 (Cx_rk pick lists), J15 (Jcsj14), J27 products APP020, J28 receipts APP021, J29 ledger APP022.</summary>
+''' <summary>Stock: Cx_rk pick lists, the Jcsj14 product drop-down, products APP020, receipts APP021, ledger APP022.</summary>
 Public Class StockTests
     ''' <summary>Adds categories (Jcsj9), plant 一厂 (Jcsj2) and three products through APP020's panel; opens a page.</summary>
     Private Shared Sub Prepare(ByVal s As Session, Optional ByVal page As String = "APP021")
@@ -99,7 +99,7 @@ Public Class StockTests
                         s.SetValue("Main", "APP021ComboBox210", "一厂")
                         s.Click("Main", "APP021Cb9", "APP021Cb7", "APP021Cb9")
                         Assert.Equal({"请填写入库单日期!", "请填写入库单编号!", "请填写入库分厂!", "无效单据,请填写单据明细!", "请检查品名或数量是否有未填写情况!"}, s.Messages)
-                        ' J15: the 品名 cell opens Jcsj14; a double-click on a product fills the line.
+                        ' The 品名 cell opens Jcsj14; a double-click on a product fills the line.
                         Assert.Equal("螺钉M6|螺钉M8|垫片D1", s.PickProduct("APP021Table2", "Jcsj14", 0))
                         Assert.Equal("螺钉|M6|个", String.Join("|", {"品名", "规格", "单位"}.Select(Function(c) s.Grid("APP021Table2").Current(c))))
                         s.Grid("APP021Table2").Current("数量") = 10

@@ -1,4 +1,4 @@
-''' <summary>J3–J12: password, messages, settings, list editors, backup, restore, initialise, Main's navigation.</summary>
+''' <summary>Password, messages, settings, list editors, backup, restore, initialise, Main's navigation.</summary>
 Public Class SystemTests
     ''' <summary>Chooses a navigation group on Main and clicks one of its entries.</summary>
     Private Shared Sub Nav(ByVal s As Session, ByVal group As Integer, ByVal button As String)
@@ -19,7 +19,7 @@ Public Class SystemTests
     End Function
 
     <Fact>
-    Public Sub J3_PasswordRefusedWhenEntriesDifferThenSavedForLogin()
+    Public Sub PasswordRefusedWhenEntriesDifferThenSavedForLogin()
         Session.Run(Sub(s)
                         s.Login()
                         Nav(s, 0, "NAPP019")
@@ -42,7 +42,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Public Sub J4_MessageAndConfirmForms()
+    Public Sub MessageAndConfirmForms()
         Session.Run(Sub(s)
                         s.Login()
                         Foxtable.Vars("Message") = "你好"
@@ -61,7 +61,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Public Sub J5_SettingsSavedShownAgainAndPrintedAsTitle()
+    Public Sub SettingsSavedShownAgainAndPrintedAsTitle()
         Session.Run(Sub(s)
                         s.Login()
                         Nav(s, 0, "NAPP016")
@@ -81,7 +81,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Public Sub J6_ListEditorsAddRefuseDuplicateDeleteAndRebuildTrees()
+    Public Sub ListEditorsAddRefuseDuplicateDeleteAndRebuildTrees()
         Session.Run(Sub(s)
                         s.Login()
                         Nav(s, 0, "NAPP016")
@@ -126,7 +126,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Public Sub J7_J8_BackupThenRestoreBringsOldDataBack()
+    Public Sub BackupThenRestoreBringsOldDataBack()
         Session.Run(Sub(s)
                         s.Login()
                         Nav(s, 0, "NAPP017")
@@ -154,7 +154,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Public Sub J9_InitialiseEmptiesBusinessDataKeepsSystemRowsAndEnds()
+    Public Sub InitialiseEmptiesBusinessDataKeepsSystemRowsAndEnds()
         Session.Run(Sub(s)
                         Dim link As String = s.Folder & "foxtable"
                         File.Copy("/bin/sleep", link)
@@ -180,7 +180,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Public Sub J10_CalculatorAndNotepadAreStarted()
+    Public Sub CalculatorAndNotepadAreStarted()
         Session.Run(Sub(s)
                         s.Login()
                         Nav(s, 1, "NAPP002")
@@ -191,7 +191,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Public Sub J11_EveryFormClosesWithItsCloseButton()
+    Public Sub EveryFormClosesWithItsCloseButton()
         Session.Run(Sub(s)
                         s.Login()
                         For Each f As String In "Klgg.Button2 Tsxx.Button1 Xtxx.Button7 Jcsj2.Button3 Jcsj4.Button3 Jcsj8.Button3 Jcsj9.Button3 Jcsj11.Button3 Xtbf.Button5 Xtcs.Button2 Cx_cg.Button4 Cx_xsd.Button3 Cx_ys.Button4 Cx_xs.Button4 Cx_rk.Button4 Cx_yf.Button4".Split(" "c)
@@ -205,7 +205,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Public Sub J12_NavigationOpensPagesAndDoubleClickClosesThem()
+    Public Sub NavigationOpensPagesAndDoubleClickClosesThem()
         Session.Run(Sub(s)
                         s.Login()
                         Dim pages As TabControl = s.Control("Main", "TabControl1")
