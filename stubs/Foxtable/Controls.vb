@@ -20,12 +20,6 @@ Namespace Foxtable.WinForm
                 Bound = Binding.Rebind(Bound, v, Me)
             End Set
         End Property
-
-        Public ReadOnly Property basecontrol As System.Windows.Forms.Control
-            Get
-                Return Me
-            End Get
-        End Property
     End Class
 
     ''' <summary>A box for numbers: Value is a Double, or Nothing while empty.</summary>
@@ -89,12 +83,6 @@ Namespace Foxtable.WinForm
                 If Not String.IsNullOrEmpty(v) Then Items.AddRange(v.Split("|"c))
                 Text = keep
             End Set
-        End Property
-
-        Public ReadOnly Property basecontrol As System.Windows.Forms.Control
-            Get
-                Return Me
-            End Get
         End Property
     End Class
 
@@ -277,19 +265,19 @@ Namespace Foxtable.WinForm
         Protected Overrides Sub OnDataBindingComplete(ByVal e As DataGridViewBindingCompleteEventArgs)
             MyBase.OnDataBindingComplete(e)
             For Each c As DataGridViewColumn In Columns
-                Dim data As System.Data.DataColumn = TryCast(Table.View.Table.Columns(c.DataPropertyName), System.Data.DataColumn)
-                If data IsNot Nothing Then c.HeaderText = data.Caption
+                Dim column As System.Data.DataColumn = Table.View.Table.Columns(c.DataPropertyName)
+                If column IsNot Nothing Then c.HeaderText = column.Caption
                 c.Visible = c.Name <> "_Identify" AndAlso (Shown Is Nothing OrElse Shown.Contains(c.DataPropertyName))
                 If Shown IsNot Nothing AndAlso c.Visible Then c.DisplayIndex = Array.IndexOf(Shown, c.DataPropertyName)
             Next
         End Sub
 
-        Friend Sub Paint(ByVal e As DataGridViewCellFormattingEventArgs, ByVal data As Foxtable.DataTable)
-            Dim h As String = If(data.Def Is Nothing, Nothing, data.Def.@DrawCell)
+        Friend Sub DrawCell(ByVal e As DataGridViewCellFormattingEventArgs, ByVal data As Foxtable.DataTable)
+            Dim handler As String = If(data.Def Is Nothing, Nothing, data.Def.@DrawCell)
             Dim v As DataRowView = TryCast(Rows(e.RowIndex).DataBoundItem, DataRowView)
-            If h Is Nothing OrElse v Is Nothing Then Return
+            If handler Is Nothing OrElse v Is Nothing Then Return
             Dim args As New DrawCellEventArgs With {.Row = New Row(data, v.Row)}
-            Host.Invoke(h, args)
+            Host.Invoke(handler, args)
             If args.Style Is Nothing Then Return
             e.CellStyle.BackColor = data.Style(args.Style).BackColor
             e.CellStyle.ForeColor = data.Style(args.Style).ForeColor

@@ -4,11 +4,11 @@
 Namespace Foxtable
 
     Public Enum DataRowState
-        Detached = 1
-        Unchanged = 2
-        Added = 4
-        Deleted = 8
-        Modified = 16
+        Detached = System.Data.DataRowState.Detached
+        Unchanged = System.Data.DataRowState.Unchanged
+        Added = System.Data.DataRowState.Added
+        Deleted = System.Data.DataRowState.Deleted
+        Modified = System.Data.DataRowState.Modified
     End Enum
 
     Public Module Sql
@@ -325,12 +325,6 @@ Namespace Foxtable
                 If value Is Nothing OrElse (TypeOf value Is String AndAlso CStr(value) = "" AndAlso Base.Table.Columns(column).DataType IsNot GetType(String)) Then value = DBNull.Value
                 Base(column) = value
             End Set
-        End Property
-
-        Public ReadOnly Property DataTable As DataTable
-            Get
-                Return Owner
-            End Get
         End Property
 
         Public ReadOnly Property RowState As DataRowState

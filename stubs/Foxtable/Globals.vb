@@ -174,7 +174,6 @@ Namespace Foxtable
     Public Class RowColEventArgs
         Inherits EventArgs
         Public Property Row As Row
-        Public Property Col As Col
     End Class
 
     Public Class BeforeShowContextMenuEventArgs
@@ -190,7 +189,6 @@ Namespace Foxtable
     Public Class DrawCellEventArgs
         Inherits EventArgs
         Public Property Row As Row
-        Public Property Col As Col
         Public Property Style As String
     End Class
 

@@ -229,8 +229,8 @@ Namespace Foxtable
 
         Default Public ReadOnly Property Item(ByVal index As Object) As Col
             Get
-                If TypeOf index Is String Then Return New Col(Owner, Owner.Grid.Columns(CStr(index)))
-                Return New Col(Owner, Shown(CInt(index)))
+                If TypeOf index Is String Then Return New Col(Owner.Grid.Columns(CStr(index)))
+                Return New Col(Shown(CInt(index)))
             End Get
         End Property
 
@@ -245,27 +245,20 @@ Namespace Foxtable
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Shown.Select(Function(c) New Col(Owner, c)).GetEnumerator()
+            Return Shown.Select(Function(c) New Col(c)).GetEnumerator()
         End Function
     End Class
 
     Public Class Col
-        Private ReadOnly Owner As Table
         Public ReadOnly Column As DataGridViewColumn
 
-        Public Sub New(ByVal owner As Table, ByVal column As DataGridViewColumn)
-            Me.Owner = owner : Me.Column = column
+        Public Sub New(ByVal column As DataGridViewColumn)
+            Me.Column = column
         End Sub
 
         Public ReadOnly Property Name As String
             Get
                 Return Column.DataPropertyName
-            End Get
-        End Property
-
-        Public ReadOnly Property Caption As String
-            Get
-                Return Column.HeaderText
             End Get
         End Property
 
@@ -311,12 +304,11 @@ Namespace Foxtable
         Public ConnectionName As String = "erp"
         Public Filter As String
         Public Order As String
-        Protected ReadOnly Name As String
         Protected From As String
         Protected ReadOnly Columns As New List(Of String)
 
         Public Sub New(ByVal name As String, ByVal table As String)
-            Me.Name = name : From = "{" & table & "}"
+            From = "{" & table & "}"
         End Sub
 
         Public Sub AddTable(ByVal table1 As String, ByVal cols1() As String, ByVal table2 As String, ByVal cols2() As String, Optional ByVal mode As JoinModeEnum = JoinModeEnum.InnerJoin)
@@ -357,18 +349,18 @@ Namespace Foxtable
         End Sub
 
         Public Overrides Function BuildDataSource() As fxDataSource
-            Dim picks As IEnumerable(Of String) = Groups.Items.Select(Function(g) g.Key & " as [" & g.Value & "]").Concat(Totals.Items.Select(Function(d) "sum(" & d.Key & ") as [" & d.Value & "]"))
+            Dim picks As IEnumerable(Of String) = Groups.Items.Select(Function(g) g.Column & " as [" & g.Name & "]").Concat(Totals.Items.Select(Function(d) "sum(" & d.Column & ") as [" & d.Name & "]"))
             Dim text As String = "select " & String.Join(",", picks) & " from " & From & Where()
-            If Groups.Items.Count > 0 Then text &= " group by " & String.Join(",", Groups.Items.Select(Function(g) g.Key))
-            Dim t As System.Data.DataTable = Query(text, ConnectionName, Totals.Items.Select(Function(x) x.Value).ToList())
+            If Groups.Items.Count > 0 Then text &= " group by " & String.Join(",", Groups.Items.Select(Function(g) g.Column))
+            Dim t As System.Data.DataTable = Query(text, ConnectionName, Totals.Items.Select(Function(x) x.Name).ToList())
             For Each c In Totals.Items.Where(Function(x) x.Caption IsNot Nothing)
-                t.Columns(c.Value).Caption = c.Caption
+                t.Columns(c.Name).Caption = c.Caption
             Next
             If VerticalTotal Then
                 Dim total As System.Data.DataRow = t.NewRow()
-                If Groups.Items.Count > 0 Then total(Groups.Items(0).Value) = "总计"
+                If Groups.Items.Count > 0 Then total(Groups.Items(0).Name) = "总计"
                 For Each x In Totals.Items
-                    total(x.Value) = t.Rows.Cast(Of System.Data.DataRow).Where(Function(r) Not r.IsNull(x.Value)).Sum(Function(r) CDbl(r(x.Value)))
+                    total(x.Name) = t.Rows.Cast(Of System.Data.DataRow).Where(Function(r) Not r.IsNull(x.Name)).Sum(Function(r) CDbl(r(x.Name)))
                 Next
                 t.Rows.Add(total)
                 t.AcceptChanges()
@@ -381,13 +373,13 @@ Namespace Foxtable
         Friend ReadOnly Items As New List(Of BuilderDef)
 
         Public Sub AddDef(ByVal column As String, Optional ByVal name As String = Nothing, Optional ByVal caption As String = Nothing, Optional ByVal flag As Boolean = False)
-            Items.Add(New BuilderDef With {.Key = column, .Value = If(name, column.Split("."c).Last()), .Caption = caption})
+            Items.Add(New BuilderDef With {.Column = column, .Name = If(name, column.Split("."c).Last()), .Caption = caption})
         End Sub
     End Class
 
     Friend Class BuilderDef
-        Public Key As String
-        Public Value As String
+        Public Column As String
+        Public Name As String
         Public Caption As String
     End Class
 

@@ -205,7 +205,7 @@ Namespace Foxtable.WinForm
                                                If e.RowIndex >= 0 AndAlso grid.Columns(e.ColumnIndex).DataPropertyName = pair(0) Then Forms(pair(1)).OpenDropDown(New CellDropDown(grid.Table, pair(0)))
                                            End Sub
             End If
-            AddHandler grid.CellFormatting, Sub(s, e) grid.Paint(e, data)
+            AddHandler grid.CellFormatting, Sub(s, e) grid.DrawCell(e, data)
             Return grid
         End Function
 
