@@ -117,13 +117,13 @@ Partial Public Module UserCode
         '添加报表标题
         Text.Text = Foxtable.GlobalProperties.DataTables("配置表").DataRows(1).Item("值") & "资金流水帐"
         Text.Style.Font = New Font("微软雅黑", 16)
-        Text.Style.TextAlignHorz = 1 '水平对齐
+        Text.Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center '水平对齐
         PrintDoc.Body.Children.Add(Text) '添加对象到打印文件
         '添加查询条件
         Text = New C1.C1Preview.RenderText
         Text.Text = "账户名称: " & Form.Controls(Vars("Pcode") & "Combobox110").value
         Text.Style.Font = New Font("微软雅黑", 10, FontStyle.Bold)
-        Text.Style.TextAlignHorz = 0
+        Text.Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left
         PrintDoc.Body.Children.Add(Text)
         '设置报表表格样式
         Table1.Style.GridLines.All = New C1.C1Preview.LineDef(0.3, Color.LightGray)
@@ -134,9 +134,9 @@ Partial Public Module UserCode
         Table1.RowGroups(0, 1).Header = C1.C1Preview.TableHeaderEnum.All '页眉重复
         For j As Integer = 0 To Table.Cols.Count - 1 Step 1
             Table1.Cells(0, j).Text = ColHead(j) '填入列标题
-            Table1.Cells(0, j).Style.TextAlignHorz = 1 '第一行水平居中对齐
+            Table1.Cells(0, j).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center '第一行水平居中对齐
             If Table.Cols(ColHead(j)).IsNumeric OrElse Table.Cols(ColHead(j)).IsDate Then
-                Table1.Cols(j).Style.TextAlignHorz = 2 '数值或日期的列设为靠右对齐
+                Table1.Cols(j).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Right '数值或日期的列设为靠右对齐
             End If
             '填入数据
             For i As Integer = 0 To Table.Rows.Count - 1 Step 1
@@ -161,7 +161,7 @@ Partial Public Module UserCode
             Text.Style.Spacing.Top = 4 '设置与上面的内容的间距
             Text.Style.Spacing.Right = 50 '设置与右边的间距
             Text.Style.Font = Table.Font
-            Text.Style.TextAlignHorz = 0
+            Text.Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left
 
             Text.Text = "查询期间: " & Form.Controls(Vars("Pcode") & "DateTimePicker110").value & " 至 " & Form.Controls(Vars("Pcode") & "DateTimePicker111").value
             PrintDoc.Body.Children.Add(Text) '添加对象到打印文件
@@ -170,7 +170,7 @@ Partial Public Module UserCode
         Text = New C1.C1Preview.RenderText
         Text.Style.Spacing.Top = 4 '设置与上面的内容的间距
         Text.Style.Spacing.Right = 50 '设置与右边的间距
-        Text.Style.TextAlignHorz = 2 '文本右对齐
+        Text.Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Right '文本右对齐
         Text.Text = "制单人:"
 
         PrintDoc.Body.Children.Add(Text)
@@ -179,8 +179,8 @@ Partial Public Module UserCode
         header.Cells(0, 0).Text = "打印日期:" & Date.Now
         ' [PageNo] and [PageCount] are filled in by the print engine at render time.
         header.Cells(0, 1).Text = "第[PageNo]页,共[PageCount]页"
-        header.Cols(0).Style.TextAlignHorz = 0
-        header.Cols(1).Style.TextAlignHorz = 2
+        header.Cols(0).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left
+        header.Cols(1).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Right
         header.Style.Borders.Bottom = New C1.C1Preview.LineDef
         header.CellStyle.Spacing.Bottom = 0.5
         header.Style.FontSize = 8
@@ -354,14 +354,14 @@ Partial Public Module UserCode
         '添加报表标题
         Text.Text = Foxtable.GlobalProperties.DataTables("配置表").DataRows(1).Item("值") & "经营利润分析表"
         Text.Style.Font = New Font("微软雅黑", 16)
-        Text.Style.TextAlignHorz = 1 '水平对齐
+        Text.Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center '水平对齐
         PrintDoc.Body.Children.Add(Text) '添加对象到打印文件
         '添加查询条件
         If Form.Controls(Vars("Pcode") & "Combobox110").value IsNot Nothing Then
             Text = New C1.C1Preview.RenderText
             Text.Text = "分厂: " & Form.Controls(Vars("Pcode") & "Combobox110").value
             Text.Style.Font = New Font("微软雅黑", 10, FontStyle.Bold)
-            Text.Style.TextAlignHorz = 0
+            Text.Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left
             PrintDoc.Body.Children.Add(Text)
         End If
         '设置报表表格样式
@@ -369,13 +369,13 @@ Partial Public Module UserCode
         Table1.CellStyle.Spacing.All = 1
         Table1.Style.Font = Table.Font '设置字体
         Table1.Rows(0).Style.BackColor = Color.Beige '设置第一行的背景色
-        Table1.Rows(0).Style.TextAlignHorz = 1 '第一行水平居中对齐
+        Table1.Rows(0).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center '第一行水平居中对齐
         Table1.RowGroups(0, 1).Header = C1.C1Preview.TableHeaderEnum.All '页眉重复
         ' The printed table has five fixed columns, whatever the grid contains.
         Table1.Cols.Count = 5
 
         For i As Integer = 0 To 4
-            Table1.Cols(i).Style.TextAlignHorz = 1
+            Table1.Cols(i).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
         Next
 
         Table1.Cells(0, 0).Text = "分厂"
@@ -403,7 +403,7 @@ Partial Public Module UserCode
             Text.Style.Spacing.Top = 4 '设置与上面的内容的间距
             Text.Style.Spacing.Right = 50 '设置与右边的间距
             Text.Style.Font = Table.Font
-            Text.Style.TextAlignHorz = 0
+            Text.Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left
 
             Text.Text = "查询期间: " & Form.Controls(Vars("Pcode") & "DateTimePicker110").value & " 至 " & Form.Controls(Vars("Pcode") & "DateTimePicker111").value
             PrintDoc.Body.Children.Add(Text) '添加对象到打印文件
@@ -413,8 +413,8 @@ Partial Public Module UserCode
         Footer.Cells(0, 0).Text = "打印日期:" & Date.Now
         Footer.Cells(0, 1).Text = "第[PageNo]页,共[PageCount]页"
 
-        Footer.Cols(0).Style.TextAlignHorz = 0
-        Footer.Cols(1).Style.TextAlignHorz = 2
+        Footer.Cols(0).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left
+        Footer.Cols(1).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Right
         Footer.Style.Borders.Top = New C1.C1Preview.LineDef
         Footer.CellStyle.Spacing.Bottom = 0.5
         Footer.Style.FontSize = 8
