@@ -3,12 +3,12 @@ Imports Foxtable
 Partial Public Module UserCode
 
    Public Sub Click_d258352d(ByVal e As Foxtable.ControlEventArgs)
-      Dim Message As String = e.Form.Controls("ListBox1").Selecteditem
+      Dim Value As String = e.Form.Controls("ListBox1").Selecteditem
 
       ' The deletion is saved to the database before the list and tree change.
-      Foxtable.GlobalProperties.DataTables("配置表").DeleteFor("项目 = 'Ywry' and 值 = '" & Replace(Message, "'", "''") & "'")
+      Foxtable.GlobalProperties.DataTables("配置表").DeleteFor("项目 = 'Ywry' and 值 = '" & Replace(Value, "'", "''") & "'")
       Foxtable.GlobalProperties.DataTables("配置表").Save()
-      e.Form.Controls("ListBox1").items.remove(Message)
+      e.Form.Controls("ListBox1").items.remove(Value)
 
       ' While Main is open, its customer tree is rebuilt from the remaining Ywry rows.
       If Foxtable.GlobalProperties.Forms("Main").Opened Then

@@ -4,17 +4,17 @@ Imports Foxtable
 Partial Public Module UserCode
 
     Public Sub Click_f2e9f370(ByVal e As Foxtable.ControlEventArgs)
-        Dim Message As String = e.Form.Controls("TextBox1").text
-        If Message <> "" Then
+        Dim Value As String = e.Form.Controls("TextBox1").text
+        If Value <> "" Then
             ' Only a Ywry value not yet in 配置表 is saved as a new row and added to the list.
-            If Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'Ywry' and 值 = '" & Replace(Message, "'", "''") & "'") Is Nothing Then
+            If Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'Ywry' and 值 = '" & Replace(Value, "'", "''") & "'") Is Nothing Then
                 Dim r1 As DataRow = Foxtable.GlobalProperties.DataTables("配置表").AddNew
                 r1("项目") = "Ywry"
-                r1("值") = Message
+                r1("值") = Value
                 r1.Save()
-                e.Form.Controls("ListBox1").items.add(Message)
+                e.Form.Controls("ListBox1").items.add(Value)
             End If
-            e.Form.Controls("ListBox1").selecteditem = Message
+            e.Form.Controls("ListBox1").selecteditem = Value
         End If
 
         ' While Main is open, its customer tree is rebuilt from 配置表 with root A and one child per

@@ -3,12 +3,12 @@ Option Compare Text
 Partial Public Module UserCode
 
     Public Sub Click_f242ee52(ByVal e As Foxtable.ControlEventArgs)
-        Dim Message As String = e.Form.Controls("ListBox1").Selecteditem
+        Dim Value As String = e.Form.Controls("ListBox1").Selecteditem
         ' No selection gives Nothing, which equals "" in VB, so nothing is deleted.
-        If Message <> "" Then
-            Foxtable.GlobalProperties.DataTables("配置表").DeleteFor("项目 ='FYLX' and 值 = '" & Replace(Message, "'", "''") & "'")
+        If Value <> "" Then
+            Foxtable.GlobalProperties.DataTables("配置表").DeleteFor("项目 ='FYLX' and 值 = '" & Replace(Value, "'", "''") & "'")
             Foxtable.GlobalProperties.DataTables("配置表").Save()
-            e.Form.Controls("ListBox1").items.remove(Message)
+            e.Form.Controls("ListBox1").items.remove(Value)
 
 
         End If

@@ -4,17 +4,17 @@ Imports Foxtable
 Partial Public Module UserCode
 
    Public Sub Click_7024141a(ByVal e As Foxtable.ControlEventArgs)
-      Dim Message As String = e.Form.Controls("TextBox1").text
-      If Message <> "" Then
+      Dim Value As String = e.Form.Controls("TextBox1").text
+      If Value <> "" Then
          ' A new SRLX value is saved only when that exact pair is not yet in 配置表.
-         Dim r As DataRow = Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'SRLX' and 值 = '" & Replace(Message, "'", "''") & "'")
+         Dim r As DataRow = Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'SRLX' and 值 = '" & Replace(Value, "'", "''") & "'")
          If r Is Nothing Then
             Dim r1 As DataRow = Foxtable.GlobalProperties.DataTables("配置表").AddNew
             r1("项目") = "SRLX"
-            r1("值") = Message
+            r1("值") = Value
             r1.Save()
-            e.Form.Controls("ListBox1").items.add(Message)
-            e.Form.Controls("ListBox1").SelectedItem = Message
+            e.Form.Controls("ListBox1").items.add(Value)
+            e.Form.Controls("ListBox1").SelectedItem = Value
             e.Form.Controls("TextBox1").text = ""
          Else
 

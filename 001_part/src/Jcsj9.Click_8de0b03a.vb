@@ -4,17 +4,17 @@ Imports Foxtable
 Partial Public Module UserCode
 
     Public Sub Click_8de0b03a(ByVal e As Foxtable.ControlEventArgs)
-        Dim Message As String = e.Form.Controls("TextBox1").text
-        If Message <> "" Then
+        Dim Value As String = e.Form.Controls("TextBox1").text
+        If Value <> "" Then
             ' Only an HPLB value not yet in 配置表 is saved as a new row and added to the list.
-            If Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'HPLB' and 值 = '" & Replace(Message, "'", "''") & "'") Is Nothing Then
+            If Foxtable.GlobalProperties.DataTables("配置表").Find("项目 = 'HPLB' and 值 = '" & Replace(Value, "'", "''") & "'") Is Nothing Then
                 Dim r1 As DataRow = Foxtable.GlobalProperties.DataTables("配置表").AddNew
                 r1("项目") = "HPLB"
-                r1("值") = Message
+                r1("值") = Value
                 r1.Save()
-                e.Form.Controls("ListBox1").items.add(Message)
+                e.Form.Controls("ListBox1").items.add(Value)
             End If
-            e.Form.Controls("ListBox1").selecteditem = Message
+            e.Form.Controls("ListBox1").selecteditem = Value
 
 
 

@@ -105,11 +105,11 @@ Partial Public Module UserCode
         Vars("Pgrid") = "收支登记"
         Dim Table1 As Foxtable.Table = Forms("Main").Controls(Vars("Pcode") & "Table1").Table
         Dim Com110 As Object = Forms("Main").Controls(Vars("Pcode") & "Combobox110")
-        Dim FormCmd As String '定义过滤选项变量,供过滤选项时用
+        Dim filter As String '定义过滤选项变量,供过滤选项时用
         ' The account is required, so the date conditions are always joined to it with And; both
         ' date bounds are inclusive.
         If Com110.value IsNot Nothing Then
-            FormCmd = "账户 = '" & Replace(Com110.value & "", "'", "''") & "'" '将控件的值添加到查询
+            filter = "账户 = '" & Replace(Com110.value & "", "'", "''") & "'" '将控件的值添加到查询
         Else '如果没选择账户，弹出提示框
             MessageBox.Show("账户为必选项!")
             Com110.Select()
@@ -119,24 +119,24 @@ Partial Public Module UserCode
         '加载开始时间
         Dim DP110 As Object = Forms("Main").Controls(Vars("Pcode") & "DateTimePicker110")
         If DP110.Value IsNot Nothing Then
-            If FormCmd > "" Then
-                FormCmd = FormCmd & " And "
+            If filter > "" Then
+                filter = filter & " And "
             End If
-            FormCmd = FormCmd & "日期 >= #" & DP110.Value & "#" '将控件的值添加到查询
+            filter = filter & "日期 >= #" & DP110.Value & "#" '将控件的值添加到查询
         End If
         DP110 = Nothing
         '加载截至时间
         Dim DP111 As Object = Forms("Main").Controls(Vars("Pcode") & "DateTimePicker111")
         If DP111.Value IsNot Nothing Then
-            If FormCmd > "" Then
-                FormCmd = FormCmd & " And "
+            If filter > "" Then
+                filter = filter & " And "
             End If
-            FormCmd = FormCmd & "日期 <= #" & DP111.Value & "#" '将控件的值添加到查询
+            filter = filter & "日期 <= #" & DP111.Value & "#" '将控件的值添加到查询
         End If
         DP111 = Nothing
         '过滤数据
         With Table1.DataTable
-            .LoadFilter = FormCmd '将筛选条件加入表格
+            .LoadFilter = filter '将筛选条件加入表格
             ' Rows load in entry order.
             .LoadOrder = "[_Identify]"
             .Load(True)

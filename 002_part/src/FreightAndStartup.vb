@@ -94,7 +94,7 @@ Partial Public Module UserCode
             Dim yue, df As Double
             Dim it As Integer
             Dim code, mins As String
-            Dim cunzai As String
+            Dim chezhu As String
 
             ' A flag of "N" records a freight charge (类型 '8'), and "Y" records a payment to an
             ' owner (类型 '9').
@@ -118,12 +118,12 @@ Partial Public Module UserCode
                 cmd.CommandText = "select top 1 [结余] from {运费登记} where 车主 in (select 车主 from {车辆表} where 车牌号 = '" & SqlText(.Controls(Var("Pcode") & "ComboBox2").value) & "') order by [_Identify] desc"
                 yue = cmd.ExecuteScalar
                 cmd.CommandText = "select top 1 车主 from {车辆表} where 车牌号 = '" & SqlText(.Controls(Var("Pcode") & "ComboBox2").value) & "'"
-                cunzai = cmd.ExecuteScalar
+                chezhu = cmd.ExecuteScalar
                 code = "insert into {运费登记} ([日期],[分厂],[车牌号],[车主],[期初],[增加应付],[减少应付],[结余],[备注],[类型])"
                 code &= " values(#" & .Controls(Var("Pcode") & "DateTimePicker1").value & "#,'" & SqlText(.Controls(Var("Pcode") & "ComboBox1").value) & "','" & SqlText(.Controls(Var("Pcode") & "ComboBox2").value) & "'"
                 ' A charge adds to the balance. For example, 期初 500 with a charge of 200 gives 结余
                 ' 700.
-                code &= ",'" & SqlText(cunzai) & "'," & yue & "," & df & ",0," & yue + df & ",'" & SqlText(.Controls(Var("Pcode") & "TextBox1").value) & "','8')"
+                code &= ",'" & SqlText(chezhu) & "'," & yue & "," & df & ",0," & yue + df & ",'" & SqlText(.Controls(Var("Pcode") & "TextBox1").value) & "','8')"
                 ' Repeats the insert until a row is reported written.
                 Do
                     cmd.CommandText = code

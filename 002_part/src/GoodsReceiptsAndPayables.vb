@@ -11,26 +11,26 @@ Partial Module UserCode
 
         Dim form As Foxtable.WinForm.Form = Forms("Main")
 
-        Dim Table0 As Foxtable.Table = form.Controls(Vars.Var("Pcode") & "Table1").Table  '主表
-        Dim Table1 As Foxtable.Table = form.Controls(Vars.Var("Pcode") & "Table2").Table  '明细表
+        Dim Table1 As Foxtable.Table = form.Controls(Vars.Var("Pcode") & "Table1").Table  '主表
+        Dim Table2 As Foxtable.Table = form.Controls(Vars.Var("Pcode") & "Table2").Table  '明细表
 
-        Dim DateTimePicker2 As Object = form.Controls(Vars.Var("Pcode") & "DateTimePicker210") '入库日期
-        Dim TextBox2 As Object = form.Controls(Vars.Var("Pcode") & "TextBox210") ' 入库单编号
-        Dim Combobox2 As Object = form.Controls(Vars.Var("Pcode") & "ComboBox210") ' 入库分厂
+        Dim DateTimePicker210 As Object = form.Controls(Vars.Var("Pcode") & "DateTimePicker210") '入库日期
+        Dim TextBox210 As Object = form.Controls(Vars.Var("Pcode") & "TextBox210") ' 入库单编号
+        Dim ComboBox210 As Object = form.Controls(Vars.Var("Pcode") & "ComboBox210") ' 入库分厂
 
-        If DateTimePicker2.Value Is Nothing Then
+        If DateTimePicker210.Value Is Nothing Then
             MessageBox.Show("请填写入库单日期!")
             form.Controls(Vars.Var("Pcode") & "DateTimePicker210").Select()
             Return Nothing
         End If
 
-        If TextBox2.Value Is Nothing Then
+        If TextBox210.Value Is Nothing Then
             MessageBox.Show("请填写入库单编号!")
             form.Controls(Vars.Var("Pcode") & "TextBox210").Select()
             Return Nothing
         End If
 
-        If Combobox2.Value Is Nothing Then
+        If ComboBox210.Value Is Nothing Then
             MessageBox.Show("请填写入库分厂!")
             form.Controls(Vars.Var("Pcode") & "ComboBox210").Select()
             Return Nothing
@@ -43,7 +43,7 @@ Partial Module UserCode
         ' Only slip type '1' is counted, so the same number under another type is not rejected.
         ' The slip itself is left out, so an opened slip saves again.
         cmd.CommandText = "select count(*) from {单据主表} where 单据编号 = '" & Replace(form.Controls(Vars.Var("Pcode") & "TextBox210").value & "", "'", "''") & "'" & " And 单据类型 = '1' And _Identify <> ?"
-        cmd.Parameters.Add("@_Identify", Val(Table0.Current("_Identify") & ""))
+        cmd.Parameters.Add("@_Identify", Val(Table1.Current("_Identify") & ""))
         Dim number As Integer = cmd.ExecuteScalar()
 
         ' This only sees slips already saved. Nothing has been written yet when it returns.
@@ -54,13 +54,13 @@ Partial Module UserCode
         End If
 
         '判断明细表有效性
-        If Table1.Rows.count = 0 Then
+        If Table2.Rows.count = 0 Then
             MessageBox.Show("无效单据,请填写单据明细!")
             Return Nothing
         End If
 
         '检查明细表数量和品名
-        For Each Trow As Foxtable.Row In Table1.Rows
+        For Each Trow As Foxtable.Row In Table2.Rows
             ' Stops at the first incomplete row, and no table is saved.
             If Trow.IsNull("品名") OrElse Trow.IsNull("数量") Then
                 MessageBox.Show("请检查品名或数量是否有未填写情况!")
@@ -69,12 +69,12 @@ Partial Module UserCode
         Next
 
         ' The header holds the sums of its lines.
-        Table0.Current("总数量") = Table1.DataTable.Compute("Sum(数量)")
-        Table0.Current("总金额") = Table1.DataTable.Compute("Sum(金额)")
+        Table1.Current("总数量") = Table2.DataTable.Compute("Sum(数量)")
+        Table1.Current("总金额") = Table2.DataTable.Compute("Sum(金额)")
         ' Both saves happen only after every check passes. Details are written before the master
         ' table.
+        Table2.DataTable.Save()
         Table1.DataTable.Save()
-        Table0.DataTable.Save()
 
         Functions.Execute("APP021Cb2")
 
@@ -86,7 +86,7 @@ Partial Module UserCode
         Foxtable.GlobalProperties.Vars.Var("Pgrid") = "入库明细账"
 
         Dim form As Foxtable.WinForm.Form = Forms("Main")
-        Dim Table3 As Foxtable.Table = form.Controls(Vars.Var("Pcode") & "Table1").Table  '数据表
+        Dim Table1 As Foxtable.Table = form.Controls(Vars.Var("Pcode") & "Table1").Table  '数据表
 
         Dim xls As String = Foxtable.GlobalProperties.ProjectPath & "Reports\入库明细账.xls"
 
@@ -97,7 +97,7 @@ Partial Module UserCode
         ' Only visible columns are exported, and a row-number column is added. The file at this
         ' fixed path is overwritten on each export.
         Flags.VisibleOnly = True
-        Table3.SaveExcel(xls, "入库明细账", Flags)
+        Table1.SaveExcel(xls, "入库明细账", Flags)
 
         Dim ps As New Foxtable.Process
 
@@ -310,7 +310,7 @@ Partial Module UserCode
         Foxtable.GlobalProperties.Vars.Var("Pgrid") = "应付账款"
 
         Dim form As Foxtable.WinForm.Form = Forms("Main")
-        Dim Table3 As Foxtable.Table = form.Controls(Vars.Var("Pcode") & "Table1").Table
+        Dim Table1 As Foxtable.Table = form.Controls(Vars.Var("Pcode") & "Table1").Table
 
         Dim xls As String = Foxtable.GlobalProperties.ProjectPath & "Reports\应付账款.xls"
         '按格式导出到Excel文件
@@ -321,7 +321,7 @@ Partial Module UserCode
 
         ' Same export settings as the receipt ledger. This writes whatever query result the grid
         ' currently holds.
-        Table3.SaveExcel(xls, "应付账款", Flags)
+        Table1.SaveExcel(xls, "应付账款", Flags)
 
         Dim ps As New Foxtable.Process
 

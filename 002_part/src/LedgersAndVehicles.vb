@@ -14,14 +14,14 @@ Partial Public Module UserCode
 		Dim Pf As Foxtable.WinForm.Form = Forms("Main")
 		Dim Grid As Foxtable.Table = Pf.Controls(Vars.Var("Pcode") & "Table1").Table
 		Dim P As New Foxtable.PrintDoc
-		Dim Rt39 As New C1.C1Preview.RenderTable
+		Dim RtTable As New C1.C1Preview.RenderTable
 		Dim Rt As New C1.C1Preview.RenderText
 		P.PageSetting.Landscape = True
 		P.PageSetting.LeftMargin = 10
 		P.PageSetting.RightMargin = 10
 		P.PageSetting.TopMargin = 20
 		P.PageSetting.BottomMargin = 20
-		Rt39.Style.Spacing.Top = 4
+		RtTable.Style.Spacing.Top = 4
 		' The title is prefixed with the 值 of the second row of 配置表, so that table needs at least
 		' two rows.
 		Rt.Text = DataTables("配置表").DataRows(1)("值") & "销售日记账"
@@ -36,52 +36,52 @@ Partial Public Module UserCode
 			Rt.Style.TextAlignHorz = AlignHorzEnum.Left
 			P.Body.Children.Add(Rt)
 		End If
-		Rt39.Style.GridLines.All = New C1.C1Preview.LineDef(0.3, Color.LightGray)
-		Rt39.CellStyle.Spacing.All = 1
-		Rt39.Style.Font = Grid.Font
-		Rt39.Rows(0).Style.BackColor = Color.Beige
-		Rt39.Rows(0).Style.TextAlignHorz = AlignHorzEnum.Center
+		RtTable.Style.GridLines.All = New C1.C1Preview.LineDef(0.3, Color.LightGray)
+		RtTable.CellStyle.Spacing.All = 1
+		RtTable.Style.Font = Grid.Font
+		RtTable.Rows(0).Style.BackColor = Color.Beige
+		RtTable.Rows(0).Style.TextAlignHorz = AlignHorzEnum.Center
 		' Row 0 is the header group, repeated at the top of every printed page.
-		Rt39.RowGroups(0, 1).Header = TableHeaderEnum.All
+		RtTable.RowGroups(0, 1).Header = TableHeaderEnum.All
 		' Eleven columns, matching header cells 0 to 10.
-		Rt39.Cols.Count = 11
-		Rt39.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Center
-		Rt39.Cols(3).Style.TextAlignHorz = AlignHorzEnum.Center
-		Rt39.Cols(4).Style.TextAlignHorz = AlignHorzEnum.Center
-		Rt39.Cols(5).Style.TextAlignHorz = AlignHorzEnum.Center
-		Rt39.Cells(0, 0).Text = "序号"
-		Rt39.Cells(0, 1).Text = "日期"
-		Rt39.Cells(0, 2).Text = "业务员"
-		Rt39.Cells(0, 3).Text = "工地名称"
-		Rt39.Cells(0, 4).Text = "品名"
-		Rt39.Cells(0, 5).Text = "规格"
-		Rt39.Cells(0, 6).Text = "单位"
-		Rt39.Cells(0, 7).Text = "数量"
-		Rt39.Cells(0, 8).Text = "单价"
-		Rt39.Cells(0, 9).Text = "金额"
-		Rt39.Cells(0, 10).Text = "单据编号"
+		RtTable.Cols.Count = 11
+		RtTable.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Center
+		RtTable.Cols(3).Style.TextAlignHorz = AlignHorzEnum.Center
+		RtTable.Cols(4).Style.TextAlignHorz = AlignHorzEnum.Center
+		RtTable.Cols(5).Style.TextAlignHorz = AlignHorzEnum.Center
+		RtTable.Cells(0, 0).Text = "序号"
+		RtTable.Cells(0, 1).Text = "日期"
+		RtTable.Cells(0, 2).Text = "业务员"
+		RtTable.Cells(0, 3).Text = "工地名称"
+		RtTable.Cells(0, 4).Text = "品名"
+		RtTable.Cells(0, 5).Text = "规格"
+		RtTable.Cells(0, 6).Text = "单位"
+		RtTable.Cells(0, 7).Text = "数量"
+		RtTable.Cells(0, 8).Text = "单价"
+		RtTable.Cells(0, 9).Text = "金额"
+		RtTable.Cells(0, 10).Text = "单据编号"
 		Dim i As Integer
 		With Grid
 			' Data goes from row i + 1 because row 0 holds the headers; an empty grid prints a
 			' header-only table.
 			For i = 0 To .Rows.Count - 1
-				Rt39.Cells(i + 1, 0).Text = i + 1
-				Rt39.Cells(i + 1, 1).Text = .Rows(i).Item("单据日期")
-				Rt39.Cells(i + 1, 2).Text = .Rows(i).Item("业务员")
-				Rt39.Cells(i + 1, 3).Text = .Rows(i).Item("工地名称")
-				Rt39.Cells(i + 1, 4).Text = .Rows(i).Item("品名")
-				Rt39.Cells(i + 1, 5).Text = .Rows(i).Item("规格")
-				Rt39.Cells(i + 1, 6).Text = .Rows(i).Item("单位")
-				Rt39.Cells(i + 1, 7).Text = .Rows(i).Item("数量")
-				Rt39.Cells(i + 1, 8).Text = .Rows(i).Item("单价")
-				Rt39.Cells(i + 1, 9).Text = .Rows(i).Item("金额")
-				Rt39.Cells(i + 1, 10).Text = .Rows(i).Item("单据编号")
+				RtTable.Cells(i + 1, 0).Text = i + 1
+				RtTable.Cells(i + 1, 1).Text = .Rows(i).Item("单据日期")
+				RtTable.Cells(i + 1, 2).Text = .Rows(i).Item("业务员")
+				RtTable.Cells(i + 1, 3).Text = .Rows(i).Item("工地名称")
+				RtTable.Cells(i + 1, 4).Text = .Rows(i).Item("品名")
+				RtTable.Cells(i + 1, 5).Text = .Rows(i).Item("规格")
+				RtTable.Cells(i + 1, 6).Text = .Rows(i).Item("单位")
+				RtTable.Cells(i + 1, 7).Text = .Rows(i).Item("数量")
+				RtTable.Cells(i + 1, 8).Text = .Rows(i).Item("单价")
+				RtTable.Cells(i + 1, 9).Text = .Rows(i).Item("金额")
+				RtTable.Cells(i + 1, 10).Text = .Rows(i).Item("单据编号")
 			Next
 		End With
-		Rt39.Cols(0).Width = 10
-		Rt39.Cols(1).Width = 30
-		Rt39.Cols(2).Width = 30
-		P.Body.Children.Add(Rt39)
+		RtTable.Cols(0).Width = 10
+		RtTable.Cols(1).Width = 30
+		RtTable.Cols(2).Width = 30
+		P.Body.Children.Add(RtTable)
 		' The query period line is printed only when the grid has rows.
 		If Grid.Rows.Count > 0 Then
 			Rt = New C1.C1Preview.RenderText
@@ -194,53 +194,53 @@ Partial Public Module UserCode
 		Dim Pf As Foxtable.WinForm.Form = Forms("Main")
 		Dim Grid As Foxtable.Table = Pf.Controls(Vars.Var("Pcode") & "Table1").Table
 		Dim P As New Foxtable.PrintDoc
-		Dim Rt22 As New C1.C1Preview.RenderTable
+		Dim RtTable As New C1.C1Preview.RenderTable
 		Dim Rt As New C1.C1Preview.RenderText
 		P.PageSetting.LeftMargin = 10
 		P.PageSetting.RightMargin = 10
 		P.PageSetting.TopMargin = 20
 		P.PageSetting.BottomMargin = 20
-		Rt22.Style.Spacing.Top = 4
+		RtTable.Style.Spacing.Top = 4
 		Rt.Text = DataTables("配置表").DataRows(1)("值") & "车辆信息表"
 		Rt.Style.Font = New Font("微软雅黑", 16)
 		Rt.Style.TextAlignHorz = AlignHorzEnum.Center
 		P.Body.Children.Add(Rt)
-		Rt22.Style.GridLines.All = New C1.C1Preview.LineDef(0.3, Color.LightGray)
-		Rt22.CellStyle.Spacing.All = 1
-		Rt22.Style.Font = Grid.Font
-		Rt22.Rows(0).Style.BackColor = Color.Beige
-		Rt22.Rows(0).Style.TextAlignHorz = AlignHorzEnum.Center
-		Rt22.RowGroups(0, 1).Header = TableHeaderEnum.All
-		Rt22.Cols.Count = 4
-		Rt22.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Center
-		Rt22.Cols(3).Style.TextAlignHorz = AlignHorzEnum.Center
-		Rt22.Cells(0, 0).Text = "序号"
-		Rt22.Cells(0, 1).Text = "车主名称"
-		Rt22.Cells(0, 2).Text = "车牌号码"
-		Rt22.Cells(0, 3).Text = "备注信息"
+		RtTable.Style.GridLines.All = New C1.C1Preview.LineDef(0.3, Color.LightGray)
+		RtTable.CellStyle.Spacing.All = 1
+		RtTable.Style.Font = Grid.Font
+		RtTable.Rows(0).Style.BackColor = Color.Beige
+		RtTable.Rows(0).Style.TextAlignHorz = AlignHorzEnum.Center
+		RtTable.RowGroups(0, 1).Header = TableHeaderEnum.All
+		RtTable.Cols.Count = 4
+		RtTable.Cols(0).Style.TextAlignHorz = AlignHorzEnum.Center
+		RtTable.Cols(3).Style.TextAlignHorz = AlignHorzEnum.Center
+		RtTable.Cells(0, 0).Text = "序号"
+		RtTable.Cells(0, 1).Text = "车主名称"
+		RtTable.Cells(0, 2).Text = "车牌号码"
+		RtTable.Cells(0, 3).Text = "备注信息"
 
 		Dim i, Rows As Integer
 		With Grid
 			For i = 0 To .Rows.Count - 1
-				Rt22.Cells(i + 1, 0).Text = i + 1
-				Rt22.Cells(i + 1, 1).Text = .Rows(i).Item("车主")
-				Rt22.Cells(i + 1, 2).Text = .Rows(i).Item("车牌号")
-				Rt22.Cells(i + 1, 3).Text = .Rows(i).Item("备注")
+				RtTable.Cells(i + 1, 0).Text = i + 1
+				RtTable.Cells(i + 1, 1).Text = .Rows(i).Item("车主")
+				RtTable.Cells(i + 1, 2).Text = .Rows(i).Item("车牌号")
+				RtTable.Cells(i + 1, 3).Text = .Rows(i).Item("备注")
 			Next
 		End With
-		Rt22.Cols(0).Width = 10
-		Rt22.Cols(1).Width = 30
-		Rt22.Cols(2).Width = 30
-		Rt22.Cols(3).Width = 30
+		RtTable.Cols(0).Width = 10
+		RtTable.Cols(1).Width = 30
+		RtTable.Cols(2).Width = 30
+		RtTable.Cols(3).Width = 30
 		'合计行
-		Rows = Rt22.Rows.Count + 1
+		Rows = RtTable.Rows.Count + 1
 		' The total text spans columns 0 to 2; column 3 is left alone.
-		Rt22.Cells(Rows, 0).SpanCols = 3
-		Rt22.Cells(Rows, 0).Style.TextAlignHorz = AlignHorzEnum.Center
-		Rt22.Cells(Rows, 0).Text = "当前合计:  " & Grid.Rows.Count & "条车辆信息."
+		RtTable.Cells(Rows, 0).SpanCols = 3
+		RtTable.Cells(Rows, 0).Style.TextAlignHorz = AlignHorzEnum.Center
+		RtTable.Cells(Rows, 0).Text = "当前合计:  " & Grid.Rows.Count & "条车辆信息."
 		'合计行
 
-		P.Body.Children.Add(Rt22)
+		P.Body.Children.Add(RtTable)
 		Rt = New C1.C1Preview.RenderText
 		Rt.Style.Spacing.Top = 4
 		Rt.Style.Spacing.Right = 50

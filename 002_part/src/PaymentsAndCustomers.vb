@@ -55,15 +55,15 @@ Partial Public Module UserCode
         sql.ExecuteNonQuery()
 
         '保存到应收应付表
-        Dim out As Double = r("金额"), ncce As Double
+        Dim out As Double = r("金额"), YuE As Double
         ' The last balance is taken from the newest row by _Identify for this supplier and type
         ' '2', so rows must be added in time order.
         sql.CommandText = "select top 1 [结余] from {应收应付} where 一级单位 = '" & Replace(r("一级单位") & "", "'", "''") & "'" & " And 类型 = '2' order by [_Identify] desc"
-        ncce = sql.ExecuteScalar
+        YuE = sql.ExecuteScalar
         Dim s3 As String = "Insert Into {应收应付} ([日期],[一级单位],[科目],[期初],[贷方],[借方],[结余],[类型],[备注])"
         ' The new balance is the last balance minus the payment: a last 结余 of 5000 and a payment
         ' of 1200 store 期初 5000, 借方 1200 and 结余 3800.
-        s3 = s3 & " values(#" & r("日期") & "#,'" & Replace(r("一级单位") & "", "'", "''") & "','采购付款'," & ncce & ",0," & out & "," & (ncce - out) & ",'2','" & Replace(r("备注") & "", "'", "''") & "')"
+        s3 = s3 & " values(#" & r("日期") & "#,'" & Replace(r("一级单位") & "", "'", "''") & "','采购付款'," & YuE & ",0," & out & "," & (YuE - out) & ",'2','" & Replace(r("备注") & "", "'", "''") & "')"
         Do
             sql.CommandText = s3
             If sql.ExecuteNonQuery > 0 Then
@@ -72,11 +72,11 @@ Partial Public Module UserCode
         Loop
         '保存到资金表
         sql.CommandText = "select top 1 [结余] from {资金表} where 账户 = '" & Replace(r("账户") & "", "'", "''") & "' order by [_Identify] desc"
-        ncce = sql.ExecuteScalar
+        YuE = sql.ExecuteScalar
         s3 = "Insert Into {资金表} ([日期],[科目],[账户],[往来单位],[期初],[收入],[支出],[结余],[单据类别],[备注])"
         ' The cash ledger runs per account the same way, with the payment as 支出 and the last 结余 as
         ' 期初.
-        s3 = s3 & " values(#" & r("日期") & "#,'采购付款','" & Replace(r("账户") & "", "'", "''") & "','" & Replace(r("一级单位") & "", "'", "''") & "'," & ncce & ",0," & out & "," & (ncce - out) & ",'2','" & Replace(r("备注") & "", "'", "''") & "')"
+        s3 = s3 & " values(#" & r("日期") & "#,'采购付款','" & Replace(r("账户") & "", "'", "''") & "','" & Replace(r("一级单位") & "", "'", "''") & "'," & YuE & ",0," & out & "," & (YuE - out) & ",'2','" & Replace(r("备注") & "", "'", "''") & "')"
         Do
             sql.CommandText = s3
             If sql.ExecuteNonQuery > 0 Then
@@ -288,7 +288,7 @@ Partial Public Module UserCode
                 Return Nothing
             End If
         Next
-        Dim r As Foxtable.Row, sql As Foxtable.SQLCommand, c As Double, ncce As Double, s3 As String
+        Dim r As Foxtable.Row, sql As Foxtable.SQLCommand, c As Double, YuE As Double, s3 As String
 
         ' With any flag other than N or Y, nothing is saved, but the form is still reset.
         If f.Controls(Var("Pcode") & "flag").value = "N" Then
@@ -306,11 +306,11 @@ Partial Public Module UserCode
             c = r("期初金额")
             ' The salesperson is the 一级单位 and the customer the 二级单位 of this receivable entry.
             sql.CommandText = "select top 1 [一级结余] from {应收应付} where 一级单位 = '" & Replace(r("业务员") & "", "'", "''") & "'" & " And 类型 = '3' order by [_Identify] desc"
-            ncce = sql.ExecuteScalar
+            YuE = sql.ExecuteScalar
             s3 = "Insert Into {应收应付} ([日期],[一级单位],[二级单位],[科目],[期初],[贷方],[借方],[结余],[类型],[备注],[一级期初],[一级结余])"
             ' The customer's own balance is just the opening amount, while 一级结余 runs per
             ' salesperson: a last 一级结余 of 20000 plus 3000 gives 23000.
-            s3 = s3 & " values(#" & Today & "#,'" & Replace(r("业务员") & "", "'", "''") & "','" & Replace(r("客户名称") & "", "'", "''") & "','期初应收'," & c & ",0,0," & c & ",'3','期初建账'," & ncce & "," & (ncce + c) & ")"
+            s3 = s3 & " values(#" & Today & "#,'" & Replace(r("业务员") & "", "'", "''") & "','" & Replace(r("客户名称") & "", "'", "''") & "','期初应收'," & c & ",0,0," & c & ",'3','期初建账'," & YuE & "," & (YuE + c) & ")"
             Do
                 sql.CommandText = s3
                 If sql.ExecuteNonQuery > 0 Then

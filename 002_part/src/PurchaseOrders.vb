@@ -31,7 +31,7 @@ Partial Public Module UserCode
         Next
         ' The payable for this posting is the sum of the detail amounts, e.g. two rows of 100 and
         ' 250 give 350.
-        Dim Balance As Double = Table2.DataTable.Compute("sum(金额)")
+        Dim Total As Double = Table2.DataTable.Compute("sum(金额)")
         ' The supplier's previous running balance is the 结余 of its latest type '2' entry, taken
         ' from the highest _Identify.
         Sc.CommandText = "select top 1 [结余] from {应收应付} where 一级单位 = '" & Replace(Table1.Current("一级单位") & "", "'", "''") & "' And 类型 = '2' order by [_Identify] desc"
@@ -40,7 +40,7 @@ Partial Public Module UserCode
         InsertSql = "Insert Into {应收应付} ([日期],[一级单位],[科目],[期初],[贷方],[借方],[结余],[类型],[备注])"
         ' The opening balance is the previous 结余, the credit is this document's total, and the new
         ' 结余 is their sum, e.g. 1000 + 350 = 1350. The document number goes into 备注.
-        InsertSql &= " values(#" & Table1.Current("单据日期") & "#,'" & Replace(Table1.Current("一级单位") & "", "'", "''") & "','采购应付'," & YuE & "," & Balance & ",0," & YuE + Balance & ",'2','" & Replace(Table1.Current("单据编号") & "", "'", "''") & "')"
+        InsertSql &= " values(#" & Table1.Current("单据日期") & "#,'" & Replace(Table1.Current("一级单位") & "", "'", "''") & "','采购应付'," & YuE & "," & Total & ",0," & YuE + Total & ",'2','" & Replace(Table1.Current("单据编号") & "", "'", "''") & "')"
 
         ' Repeats the insert until a row is written.
         Do
