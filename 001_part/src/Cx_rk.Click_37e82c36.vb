@@ -26,7 +26,7 @@ Partial Public Module UserCode
             Else
 
                 ' Single quotes are doubled so the literal stays intact: A'B becomes 'A''B'.
-                Filter = "{单据主表}.分厂 = " & "'" & Replace(CStr(F1.value), "'", "''") & "'"
+                Filter = "{单据主表}.分厂 = " & "'" & Replace(F1.value, "'", "''") & "'"
 
             End If
             F1 = Nothing
@@ -36,7 +36,7 @@ Partial Public Module UserCode
 
             Else
                 If Filter > "" Then Filter &= " And "
-                Filter &= "品名 = " & "'" & Replace(CStr(F2.value), "'", "''") & "'"
+                Filter &= "品名 = " & "'" & Replace(F2.value, "'", "''") & "'"
             End If
             F2 = Nothing
 
@@ -45,7 +45,7 @@ Partial Public Module UserCode
 
             Else
                 If Filter > "" Then Filter &= " And "
-                Filter &= "规格 = " & "'" & Replace(CStr(F3.value), "'", "''") & "'"
+                Filter &= "规格 = " & "'" & Replace(F3.value, "'", "''") & "'"
             End If
             F3 = Nothing
 

@@ -24,7 +24,7 @@ Partial Public Module UserCode
             Else
 
                 ' Quotes are doubled so a value like A'B becomes 'A''B'.
-                Filter = "{单据主表}.分厂 = " & "'" & Replace(CStr(F1.value), "'", "''") & "'"
+                Filter = "{单据主表}.分厂 = " & "'" & Replace(F1.value, "'", "''") & "'"
 
             End If
             F1 = Nothing
@@ -34,7 +34,7 @@ Partial Public Module UserCode
 
             Else
                 If Filter > "" Then Filter &= " And "
-                Filter &= "{单据主表}.一级单位 = " & "'" & Replace(CStr(F2.value), "'", "''") & "'"
+                Filter &= "{单据主表}.一级单位 = " & "'" & Replace(F2.value, "'", "''") & "'"
             End If
             F2 = Nothing
 
@@ -44,7 +44,7 @@ Partial Public Module UserCode
 
             Else
                 If Filter > "" Then Filter &= " And "
-                Filter &= "{单据主表}.二级单位 = " & "'" & Replace(CStr(F3.value), "'", "''") & "'"
+                Filter &= "{单据主表}.二级单位 = " & "'" & Replace(F3.value, "'", "''") & "'"
             End If
             F3 = Nothing
 
@@ -54,7 +54,7 @@ Partial Public Module UserCode
 
             Else
                 If Filter > "" Then Filter &= " And "
-                Filter &= "品名 = " & "'" & Replace(CStr(F4.value), "'", "''") & "'"
+                Filter &= "品名 = " & "'" & Replace(F4.value, "'", "''") & "'"
             End If
             F4 = Nothing
 
@@ -67,7 +67,7 @@ Partial Public Module UserCode
 
 
                 If Filter > "" Then Filter &= " And "
-                Filter &= "规格 = " & "'" & Replace(CStr(F5.value), "'", "''") & "'"
+                Filter &= "规格 = " & "'" & Replace(F5.value, "'", "''") & "'"
 
 
             End If

@@ -26,7 +26,7 @@ Partial Public Module UserCode
 
             ' This is a single table, so column names need no table prefix. Quotes are doubled:
             ' A'B becomes 'A''B'.
-            filter = "分厂 = " & "'" & Replace(CStr(F1.value), "'", "''") & "'"
+            filter = "分厂 = " & "'" & Replace(F1.value, "'", "''") & "'"
 
          End If
          F1 = Nothing
@@ -36,7 +36,7 @@ Partial Public Module UserCode
 
          Else
             If filter > "" Then filter &= " And "
-            filter &= "一级单位 = " & "'" & Replace(CStr(F2.value), "'", "''") & "'"
+            filter &= "一级单位 = " & "'" & Replace(F2.value, "'", "''") & "'"
          End If
          F2 = Nothing
 
@@ -46,7 +46,7 @@ Partial Public Module UserCode
 
          Else
             If filter > "" Then filter &= " And "
-            filter &= "二级单位 = " & "'" & Replace(CStr(F3.value), "'", "''") & "'"
+            filter &= "二级单位 = " & "'" & Replace(F3.value, "'", "''") & "'"
          End If
          F3 = Nothing
 

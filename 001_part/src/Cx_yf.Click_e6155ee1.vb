@@ -24,7 +24,7 @@ Partial Public Module UserCode
 
                 ' There is one table and no join, so columns need no prefix. Quotes are doubled:
                 ' A'B becomes 'A''B'.
-                Filter = "分厂 = " & "'" & Replace(CStr(F1.value), "'", "''") & "'"
+                Filter = "分厂 = " & "'" & Replace(F1.value, "'", "''") & "'"
 
             End If
             F1 = Nothing
@@ -34,7 +34,7 @@ Partial Public Module UserCode
 
             Else
                 If Filter > "" Then Filter &= " And "
-                Filter &= "车主 = " & "'" & Replace(CStr(F2.value), "'", "''") & "'"
+                Filter &= "车主 = " & "'" & Replace(F2.value, "'", "''") & "'"
             End If
             F2 = Nothing
 
@@ -44,7 +44,7 @@ Partial Public Module UserCode
 
             Else
                 If Filter > "" Then Filter &= " And "
-                Filter &= "车牌号 = " & "'" & Replace(CStr(F3.value), "'", "''") & "'"
+                Filter &= "车牌号 = " & "'" & Replace(F3.value, "'", "''") & "'"
             End If
             F3 = Nothing
 

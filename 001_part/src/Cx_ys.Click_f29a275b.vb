@@ -24,7 +24,7 @@ Partial Public Module UserCode
             Else
                 If Filter > "" Then Filter &= " And "
                 ' Quotes are doubled so A'B becomes 'A''B'.
-                Filter &= "一级单位 = " & "'" & Replace(CStr(F2.value), "'", "''") & "'"
+                Filter &= "一级单位 = " & "'" & Replace(F2.value, "'", "''") & "'"
             End If
             F2 = Nothing
 
@@ -34,7 +34,7 @@ Partial Public Module UserCode
 
             Else
                 If Filter > "" Then Filter &= " And "
-                Filter &= "二级单位 = " & "'" & Replace(CStr(F3.value), "'", "''") & "'"
+                Filter &= "二级单位 = " & "'" & Replace(F3.value, "'", "''") & "'"
             End If
             F3 = Nothing
 

@@ -3,7 +3,7 @@ Imports Foxtable
 Partial Public Module UserCode
 
    Public Sub DropDownOpening_6cb8ec6e(ByVal e As Foxtable.FormEventArgs)
-      Dim L As Foxtable.WinForm.ListBox = DirectCast(e.Form.Controls("ListBox1"), Foxtable.WinForm.ListBox)
+      Dim L As Foxtable.WinForm.ListBox = e.Form.Controls("ListBox1")
       ' The list is cleared first, so each opening shows the FYLX values only once.
       L.Items.Clear()
 

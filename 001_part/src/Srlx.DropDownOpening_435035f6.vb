@@ -5,7 +5,7 @@ Partial Public Module UserCode
     Public Sub DropDownOpening_435035f6(ByVal e As Foxtable.FormEventArgs)
 
 
-        Dim L As Foxtable.WinForm.ListBox = DirectCast(e.Form.Controls("ListBox1"), Foxtable.WinForm.ListBox)
+        Dim L As Foxtable.WinForm.ListBox = e.Form.Controls("ListBox1")
         ' The list is cleared first, so reopening the drop-down does not show the SRLX values
         ' twice.
         L.Items.Clear()

@@ -136,7 +136,6 @@ Partial Public Module UserCode
 			Vars.Var("Pcode") = "APP009"
 			Vars.Var("Pgrid") = "销售出货"
 			Dim frm As WinForm.Form = Forms("Main")
-			Dim sp As WinForm.SplitContainer = frm.Controls(Vars.Var("Pcode") & "SplitContainer1")
 			Dim bdt As Table = frm.Controls(Vars.Var("Pcode") & "Table1").Table
 			Dim mdt As Table = frm.Controls(Vars.Var("Pcode") & "Table2").Table
 			If bdt.Current Is Nothing Then

@@ -16,7 +16,6 @@ Partial Public Module UserCode
         Vars.Var("Pgrid") = "成品入库"
 
         Dim Form As WinForm.Form = Forms("Main")
-        Dim SplitContainer1 As WinForm.SplitContainer = Form.Controls(Vars.Var("Pcode") & "SplitContainer1")
         Dim Table1 As Table = Form.Controls(Vars.Var("Pcode") & "Table1").Table
         Dim Table2 As Table = Form.Controls(Vars.Var("Pcode") & "Table2").Table
         If Table1.Current Is Nothing Then Return Nothing
@@ -303,7 +302,6 @@ Partial Public Module UserCode
         Vars.Var("Pgrid") = "成品入库"
 
         Dim Form As WinForm.Form = Forms("Main")
-        Dim Table1 As Table = Form.Controls(Vars.Var("Pcode") & "Table1").Table
         Dim Table2 As Table = Form.Controls(Vars.Var("Pcode") & "Table2").Table
         If Table2.Current IsNot Nothing Then
             ' The row is removed in memory only, so AAPP021CB6 can still undo it.

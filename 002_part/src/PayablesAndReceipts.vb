@@ -93,7 +93,7 @@ Partial Public Module UserCode
             For Item = 0 To .Rows.Count - 1
 
                 If T.Cols.Contains("供应商") Then
-                    LabelTable.Cells(Item + 1, 0).Text = CStr(.Rows(Item)("供应商"))
+                    LabelTable.Cells(Item + 1, 0).Text = .Rows(Item)("供应商")
                 Else
                     ' The row number is 1-based, while the data rows start at table row 1 under
                     ' the header.

@@ -69,7 +69,6 @@ Partial Public Module UserCode
         Vars("Pgrid") = "原料采购"
 
         Dim form As WinForm.Form = Forms("Main")
-        Dim Table1 As Table = form.Controls(Vars("Pcode") & "Table1").Table
         Dim Table2 As Table = form.Controls(Vars("Pcode") & "Table2").Table
 
         ' Removes only the selected detail line. It does nothing when no line is selected.

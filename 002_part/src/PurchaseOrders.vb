@@ -66,12 +66,11 @@ Partial Public Module UserCode
         Vars.Var("Pgrid") = "原料采购"
 
         Dim WinForm As Foxtable.WinForm.Form = Forms("Main")
-        Dim SC1 = CType(WinForm.Controls(Vars.Var("Pcode") & "SplitContainer1"), Foxtable.WinForm.SplitContainer)
         Dim Table1 As Foxtable.Table = WinForm.Controls(Vars.Var("Pcode") & "Table1").Table
         Dim Table2 As Foxtable.Table = WinForm.Controls(Vars.Var("Pcode") & "Table2").Table
         If Table1.Current Is Nothing Then Return Nothing
         ' A posted document has already changed stock and payables, so it cannot be deleted.
-        If CBool(Table1.Current("记账标志")) Then
+        If Table1.Current("记账标志") Then
             MessageBox.Show("单据已记账,无法删除!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return Nothing
         End If

@@ -12,7 +12,7 @@ Partial Module UserCode
         Dim FM As Foxtable.WinForm.Form = Forms("Main")
         ' Control names are the screen code plus a suffix, so Pcode must be set before any control
         ' is looked up.
-        Dim sp As Foxtable.WinForm.SplitContainer = CType(FM.Controls(Vars.Var("Pcode") & "SplitContainer1"), Foxtable.WinForm.SplitContainer)
+        Dim sp As Foxtable.WinForm.SplitContainer = FM.Controls(Vars.Var("Pcode") & "SplitContainer1")
         Dim MT As Foxtable.DataTable = FM.Controls(Vars.Var("Pcode") & "Table1").Table.DataTable
         Dim DT As Foxtable.DataTable = FM.Controls(Vars.Var("Pcode") & "Table2").Table.DataTable
         ' Redraw is paused so the grids and panels do not flicker while they change.
@@ -78,7 +78,6 @@ Partial Module UserCode
         Vars.Var("Pgrid") = "销售出货"
 
         Dim FM As Foxtable.WinForm.Form = Forms("Main")
-        Dim MT As Foxtable.Table = FM.Controls(Vars.Var("Pcode") & "Table1").Table
         Dim DT As Foxtable.Table = FM.Controls(Vars.Var("Pcode") & "Table2").Table
         ' With no detail line selected, nothing is deleted.
         If DT.Current Is Nothing Then Exit Function
@@ -127,8 +126,8 @@ Partial Module UserCode
         If MT.Current.DataRow.RowState = Foxtable.DataRowState.Added Then
             SQL = New Foxtable.SQLCommand
             SQL.ConnectionName = "erp"
-            SQL.CommandText = "select count(*) from {单据主表} where 单据编号 = '" & Replace(CStr(FM.Controls(Vars.Var("Pcode") & "TextBox210").value), "'", "''") & "' And 单据类型 = '3'"
-            Answer = CInt(SQL.ExecuteScalar)
+            SQL.CommandText = "select count(*) from {单据主表} where 单据编号 = '" & Replace(FM.Controls(Vars.Var("Pcode") & "TextBox210").value, "'", "''") & "' And 单据类型 = '3'"
+            Answer = SQL.ExecuteScalar
             If Answer > 0 Then
                 MessageBox.Show("销售单编号重复,请仔细核对!")
                 FM.Controls(Vars.Var("Pcode") & "TextBox210").Select()
