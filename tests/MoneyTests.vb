@@ -2,7 +2,7 @@
 Public Class MoneyTests
     Private Shared Sub Enter(ByVal s As Session, ByVal prefix As String, ByVal button As String, ByVal ParamArray pairs() As Object)
         For i As Integer = 0 To pairs.Length - 1 Step 2
-            s.SetValue("Main", prefix & CStr(pairs(i)), pairs(i + 1))
+            s.SetValue("Main", prefix & pairs(i), pairs(i + 1))
         Next
         s.Click("Main", prefix & button)
     End Sub

@@ -53,7 +53,7 @@ Public Class SalesTests
             s.SetValue("Main", "APP007TextBox2", "北路1号")
             s.Click("Main", "APP007Cb6")
             Assert.Equal("北路1号", s.Scalar("select 客户地址 from 客户表 where 客户名称 = '工地B'"))
-            Dim tree As TreeView = CType(s.Control("Main", "APP007TreeView1"), TreeView)
+            Dim tree As TreeView = s.Control("Main", "APP007TreeView1")
             Assert.Equal({"张三"}, tree.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
             tree.SelectedNode = tree.Nodes(0).Nodes(0)
             Assert.Equal(2, t.Rows.Count)

@@ -55,7 +55,7 @@ Public Class Session
     Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.GetType().Name.Contains("MessageBox") Then
-                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                Messages.Add(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
                 Dim answer As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text = Reply.ToString())
                 If answer Is Nothing Then f.Close() Else answer.PerformClick()
             ElseIf f.Text = "打印预览" Then

@@ -7,7 +7,7 @@ Public Class SystemTests
     End Sub
 
     Private Shared Function Tsxx(ByVal s As Session) As String
-        Return If(s.Form("Tsxx").Opened, CStr(s.Control("Tsxx", "Label1").Text), Nothing)
+        Return If(s.Form("Tsxx").Opened, s.Control("Tsxx", "Label1").Text, Nothing)
     End Function
 
     Private Shared Function Items(ByVal s As Session, ByVal form As String) As List(Of String)
